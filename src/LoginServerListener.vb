@@ -1,0 +1,45 @@
+''' <summary>
+''' Accepts login clients on TCP port 12200 on every interface. A connection stays in
+''' m_ConnectionList until DoLoginCallback hands it to the session manager.
+''' </summary>
+Public Class LoginServerListener
+    '   listener
+    Private m_LoginServer As System.Net.Sockets.TcpListener
+    Private Shared m_ConnectionList As List(Of LoginConnection) = New List(Of LoginConnection)
+
+    Sub New()
+        Dim point = New Net.IPEndPoint(Net.IPAddress.Any, 12200)
+
+
+        m_LoginServer = New System.Net.Sockets.TcpListener(point)
+        m_LoginServer.Start()
+        m_LoginServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), Me)
+    End Sub
+
+    Public Shared Sub DoAcceptSocketCallback(ar As IAsyncResult)
+        Dim par As LoginServerListener = CType(ar.AsyncState, LoginServerListener)
+
+        ' ShutDown clears m_LoginServer before Stop, so a callback fired by stopping returns
+        ' here.
+        If par.m_LoginServer Is Nothing Then Return
+
+        Dim sock As Net.Sockets.Socket = par.m_LoginServer.EndAcceptSocket(ar)
+
+        Dim conm = New LoginConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
+        m_ConnectionList.Add(conm)
+
+        par.m_LoginServer.BeginAcceptTcpClient(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
+    End Sub
+
+    Public Shared Sub DoLoginCallback(ar As IAsyncResult)
+        Dim par As LoginConnection = CType(ar.AsyncState, LoginConnection)
+        m_ConnectionList.Remove(par)
+        EcoDresserverGlobal.theApp.m_Sessions.CreateSession(par)
+    End Sub
+
+    Public Sub ShutDown()
+        Dim sv As Net.Sockets.TcpListener = m_LoginServer
+        m_LoginServer = Nothing
+        sv.Stop()
+    End Sub
+End Class
