@@ -12,7 +12,10 @@
     Public m_Count As Int16
 
     Public Enum StoragePos As Byte
+        SP_Container = &H0
+        Inventory = &H1
         SP_Body = &H2
+        SP_Zero = SP_Body
         SP_Head = &H7
         SP_Head_Accessory = &H8
         SP_Chest_Accessory = &HA
@@ -25,7 +28,10 @@
         SP_Socks = &H11
         SP_Partner = &H12
         SP_Effect = &H13
+        SP_EqStt = SP_Head
+        SP_EqWDLact2 = SP_Effect
         SP_Warehouse13 = 30
+        SP_Warehouse1 = SP_Warehouse13
         SP_Warehouse2 = 32
         SP_Warehouse4 = 33
         SP_FG_GardenItem = 73

@@ -465,6 +465,12 @@ Public Class LibEcoDr
         FILE_COUNT
     End Enum
 
+    Enum ArchiveType
+        ID_MASTER = FileIndex.ARCHIVE_XLS_TABLE
+        ID_MAP = FileIndex.ARCHIVE_MAP_MAP
+        ID_MAP_ARC = FileIndex.ARCHIVE_MAP_EEF
+    End Enum
+
     ''' <summary>
     ''' Returns Nothing when TestNamedDatFileW returns 0. GetReadBuffer copies what that call
     ''' loaded, so it must come second.

@@ -27,4 +27,9 @@ Public Class PacketReader
 
         Return IPAddress.NetworkToHostOrder(MyBase.ReadInt32)
     End Function
+
+    Public Function ReadTSTR() As String
+        Dim b() As Byte = ReadBytes(ReadByte())
+        Return System.Text.Encoding.UTF8.GetString(b).TrimEnd(vbNullChar)
+    End Function
 End Class

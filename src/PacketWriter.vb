@@ -44,8 +44,28 @@ Public Class PacketWriter
     End Sub
 
 
+    Public Sub WriteShort(ByVal value As Short)
+        Write(value)
+    End Sub
+
+    Public Sub WriteLong(ByVal value As Long)
+        Write(value)
+    End Sub
+
     Public Function WB(ByVal value As Byte) As PacketWriter
         MyBase.Write(value)
+        Return Me
+    End Function
+    Public Function WW(ByVal value As Short) As PacketWriter
+        Write(value)
+        Return Me
+    End Function
+    Public Function WD(ByVal value As Integer) As PacketWriter
+        Write(value)
+        Return Me
+    End Function
+    Public Function WQ(ByVal value As Long) As PacketWriter
+        Write(value)
         Return Me
     End Function
     Public Function WAW(ByVal value() As Int16) As PacketWriter
@@ -77,6 +97,12 @@ Public Class PacketWriter
         Next
         Return Me
     End Function
+
+    Public Sub WriteTSTR(ByVal Text As String)
+        Dim b() As Byte = System.Text.Encoding.UTF8.GetBytes(Text)
+        WB(CByte(b.Length))
+        MyBase.Write(b)
+    End Sub
 
     Public Sub WriteTZSTR(ByVal Text As String)
         WriteTSTR(Text + vbNullChar)

@@ -97,6 +97,10 @@ Public Class Partner
 
     End Sub
 
+    Public Sub SetTarget(ByVal X As Integer, ByVal Y As Integer)
+        m_TargetLocation = New Point(X, Y)
+    End Sub
+
     Private Sub WriteFundamental(ByVal pw As PacketWriter)
         pw.WriteByte(race)
         pw.WriteByte(form)

@@ -82,9 +82,9 @@ Public Class LayoutList
 
         Dim FurnitureElm = theApp.m_ItemManager.GetElement(Result.ItemID)
         If IsRoom Then
-            Result.Pos = Item.StoragePos.SP_FG_RoomItem
+            Result.Pos = EcoDresserver.Item.StoragePos.SP_FG_RoomItem
         Else
-            Result.Pos = Item.StoragePos.SP_FG_GardenItem
+            Result.Pos = EcoDresserver.Item.StoragePos.SP_FG_GardenItem
         End If
 
         Add(Result)

@@ -201,7 +201,7 @@ Namespace SubSystem
         ''' The lookup is by InstanceID alone, so IsRoom does not narrow it.
         ''' </summary>
         Public Sub MoveFurniture(ByVal IsRoom As Boolean, ByVal InstanceID As Integer, ByVal LocRot() As Short)
-            Dim l As Layout = m_Garden.FurnitureLayoutList.Move(InstanceID, LocRot)
+            m_Garden.FurnitureLayoutList.Move(InstanceID, LocRot)
         End Sub
         Public Function RemoveFurniture(ByVal IsRoom As Boolean, ByVal InstanceID As Integer) As Item
             Return m_Garden.FurnitureLayoutList.RemoveFurniture(InstanceID)

@@ -1,0 +1,3 @@
+Public Module EcoDresserverGlobal
+    Public theApp As EcoDresserverApp
+End Module
