@@ -112,3 +112,111 @@ Public Class EcoClientConnection
         m_Client.Close()
     End Sub
 End Class
+
+''' <summary>
+''' The client's way through the three servers, step by step.
+''' </summary>
+Public Class EcoClient
+    Public m_Login As EcoClientConnection
+    Public m_Message As EcoClientConnection
+    Public m_Game As EcoClientConnection
+    Public m_Account As String
+    Public m_Password As String
+
+    Public Sub New(ByVal account As String, ByVal password As String)
+        m_Account = account
+        m_Password = password
+    End Sub
+
+    ''' <summary>Login server: 0x1F → 0x20 (0 when the account exists)</summary>
+    Public Function LoginToLoginServer(ByVal host As String, ByVal port As Integer) As Integer
+        m_Login = New EcoClientConnection(host, port)
+        m_Login.SendLogin(&H1F, m_Account, m_Password)
+        Return m_Login.ReceiveUntil(&H20).ReadInt32()
+    End Function
+
+    ''' <summary>World list: 0x31 → 0x32, 0x33 (name, host:port) ..., 0x34</summary>
+    Public Function GetWorlds() As List(Of String())
+        Dim pw As New PacketWriter()
+        pw.Init(&H31)
+        m_Login.Send(pw)
+        Dim worlds As New List(Of String())
+        m_Login.ReceiveUntil(&H32)
+        Do
+            Dim p() As Byte = m_Login.Receive()
+            If EcoClientConnection.GetOpcode(p) = &H34 Then Return worlds
+            Dim pr As New PacketReader(p, 4, p.Length - 4)
+            worlds.Add(New String() {pr.ReadTSTR(), pr.ReadTSTR()})
+        Loop
+    End Function
+
+    ''' <summary>Message server login: the names of the four slots from 0x28</summary>
+    Public Function LoginToMessageServer(ByVal host As String, ByVal port As Integer) As String()
+        m_Message = New EcoClientConnection(host, port)
+        m_Message.SendLogin(&H1F, m_Account, m_Password)
+        Return ReadSlots()
+    End Function
+
+    Public Function ReadSlots() As String()
+        Dim slots As PacketReader = m_Message.ReceiveUntil(&H28)
+        Dim names(slots.ReadByte() - 1) As String
+        For i As Integer = 0 To names.Length - 1
+            names(i) = slots.ReadTSTR()
+        Next
+        Return names
+    End Function
+
+    ''' <summary>0xA0 → 0xA1 with the result</summary>
+    Public Function CreateCharacter(ByVal slot As Byte, ByVal name As String, ByVal race As Byte, ByVal sex As Byte) As Integer
+        Dim pw As New PacketWriter()
+        pw.Init(&HA0)
+        pw.WB(slot)
+        pw.WriteTSTR(name)
+        pw.WB(race).WB(sex).WW(0).WB(0).WW(0)
+        m_Message.Send(pw)
+        Return m_Message.ReceiveUntil(&HA1).ReadInt32()
+    End Function
+
+    ''' <summary>0xA7 → 0xA8 with the map id</summary>
+    Public Function SelectCharacter(ByVal slot As Byte) As Integer
+        Dim pw As New PacketWriter()
+        pw.Init(&HA7)
+        pw.WB(slot)
+        m_Message.Send(pw)
+        Return m_Message.ReceiveUntil(&HA8).ReadInt32()
+    End Function
+
+    ''' <summary>0x32 → 0x33 with the game server, then its login: 0x0A → 11, 15; 0x10 → 0x11</summary>
+    Public Function LoginToGameServer() As Integer
+        Dim pw As New PacketWriter()
+        pw.Init(&H32)
+        pw.WB(0)
+        m_Message.Send(pw)
+        Dim gs As PacketReader = m_Message.ReceiveUntil(&H33)
+        gs.ReadByte()
+        m_Game = New EcoClientConnection(gs.ReadTSTR(), gs.ReadInt32())
+        pw.Init(&HA)
+        pw.WD(0).WD(0)
+        m_Game.Send(pw)
+        m_Game.ReceiveUntil(11)
+        m_Game.ReceiveUntil(15)
+        m_Game.SendLogin(&H10, m_Account, m_Password)
+        Return m_Game.ReceiveUntil(&H11).ReadInt32()
+    End Function
+
+    ''' <summary>As a client entering a map: 0x1FD, 0x11FE</summary>
+    Public Sub EnterMap()
+        Dim pw As New PacketWriter()
+        pw.Init(&H1FD)
+        pw.WD(0).WB(0).WB(0)
+        m_Game.Send(pw)
+        pw.Init(&H11FE)
+        m_Game.Send(pw)
+    End Sub
+
+    Public Sub Close()
+        For Each c In {m_Game, m_Message, m_Login}
+            If c IsNot Nothing Then c.Close()
+        Next
+    End Sub
+End Class

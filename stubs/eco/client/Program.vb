@@ -14,71 +14,26 @@ Module Program
         Dim lst As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "server.lst"))
         Dim server() As String = lst.Split(","c)(1).Split(":"c)
 
-        Dim pw As New PacketWriter()
-        Dim login As New EcoClientConnection(server(0), CInt(server(1)))
-        login.SendLogin(&H1F, account, password)
-        If login.ReceiveUntil(&H20).ReadInt32() <> 0 Then
+        Dim client As New EcoClient(account, password)
+        If client.LoginToLoginServer(server(0), CInt(server(1))) <> 0 Then
             Console.WriteLine("login failed")
             Return 1
         End If
-        pw.Init(&H31)
-        login.Send(pw)
-        Dim world() As String = Nothing
-        Do
-            Dim p() As Byte = login.Receive()
-            If EcoClientConnection.GetOpcode(p) = &H34 Then Exit Do
-            If EcoClientConnection.GetOpcode(p) = &H33 Then
-                Dim pr As New PacketReader(p, 4, p.Length - 4)
-                Dim name As String = pr.ReadTSTR()
-                Dim address() As String = pr.ReadTSTR().Split(":"c)
-                If address(0) = server(0) Then world = address
-            End If
-        Loop
-
-        Dim message As New EcoClientConnection(world(0), CInt(world(1)))
-        message.SendLogin(&H1F, account, password)
-        Dim slots As PacketReader = message.ReceiveUntil(&H28)
-        slots.ReadByte()
-        Dim empty As Boolean = True
-        For i As Integer = 0 To 3
-            If slots.ReadTSTR() <> "" Then empty = False
-        Next
-        If empty Then
-            pw.Init(&HA0)
-            pw.WB(0)
-            pw.WriteTSTR(account)
-            pw.WB(0).WB(0).WW(0).WB(0).WW(0)
-            message.Send(pw)
-            Console.WriteLine("create {0}", message.ReceiveUntil(&HA1).ReadInt32())
+        Dim world() As String = client.GetWorlds().First(Function(w) w(1).StartsWith(server(0) & ":"))(1).Split(":"c)
+        If client.LoginToMessageServer(world(0), CInt(world(1))).All(Function(n) n = "") Then
+            Console.WriteLine("create {0}", client.CreateCharacter(0, account, 0, 0))
         End If
-        pw.Init(&HA7)
-        pw.WB(0)
-        message.Send(pw)
-        Console.WriteLine("map {0}", message.ReceiveUntil(&HA8).ReadInt32())
-        pw.Init(&H32)
-        pw.WB(0)
-        message.Send(pw)
-        Dim gs As PacketReader = message.ReceiveUntil(&H33)
-        gs.ReadByte()
-        Dim game As New EcoClientConnection(gs.ReadTSTR(), gs.ReadInt32())
-        pw.Init(&HA)
-        pw.WD(0).WD(0)
-        game.Send(pw)
-        game.SendLogin(&H10, account, password)
-        If game.ReceiveUntil(&H11).ReadInt32() <> 0 Then
+        Console.WriteLine("map {0}", client.SelectCharacter(0))
+        If client.LoginToGameServer() <> 0 Then
             Console.WriteLine("game login failed")
             Return 1
         End If
-        pw.Init(&H1FD)
-        pw.WD(0).WB(0).WB(0)
-        game.Send(pw)
-        pw.Init(&H11FE)
-        game.Send(pw)
+        client.EnterMap()
 
         Do
             Dim p() As Byte
             Try
-                p = game.Receive()
+                p = client.m_Game.Receive()
             Catch ex As IO.IOException
                 Continue Do
             End Try

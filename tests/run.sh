@@ -1,0 +1,16 @@
+#!/usr/bin/env bash
+# Installs what is needed, builds the program, its stand-ins and the tests, and runs the tests
+# under Mono and Xvfb. The results go to tests/TestResults/results.xml.
+set -e
+cd "$(dirname "$0")/.."
+if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || ! command -v xauth >/dev/null \
+   || [ ! -e /usr/lib/mono/4.5/System.Windows.Forms.dll ]; then
+  apt-get update -qq
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-devel libmono-system-windows-forms4.0-cil xvfb xauth >/dev/null
+fi
+dotnet build -nologo -v q stubs/eco/client/eco.vbproj
+dotnet build -nologo -v q tests/EcoDresserver.Tests.vbproj
+mkdir -p tests/TestResults
+cd tests/bin/Debug/net48
+xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+  EcoDresserver.Tests.dll -noshadow -parallel none -xml ../../../TestResults/results.xml
