@@ -332,6 +332,24 @@ Partial Public Class MainForm
 
     Public Delegate Sub ImportDelegate(ByVal s As String)
 
+    ''' <summary>
+    ''' EcoDresserからの着せ替え(WM_COPYDATA)を開いているキャラクター編集、なければセッションへ渡す
+    ''' </summary>
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        If m.Msg = WM_COPYDATA Then
+            Dim cds As COPYDATASTRUCT = CType(m.GetLParam(GetType(COPYDATASTRUCT)), COPYDATASTRUCT)
+            Dim import As ImportDelegate = Nothing
+            Dim session As Session = theApp.m_Sessions.GetSession(0)
+            If m_CharaEditForm IsNot Nothing Then
+                import = AddressOf m_CharaEditForm.Import
+            ElseIf session IsNot Nothing AndAlso session.GetGameConnection IsNot Nothing Then
+                import = AddressOf session.GetGameConnection.Import
+            End If
+            If import IsNot Nothing Then import(cds.lpData)
+        End If
+        MyBase.WndProc(m)
+    End Sub
+
     Private Sub VersionInfoMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VersionInfoMenuItem.Click
         If theApp.m_Sessions.GetCount > 0 Then
             Dim session As Session = theApp.m_Sessions.GetSession(0)

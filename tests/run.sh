@@ -10,6 +10,9 @@ if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || ! command
 fi
 dotnet build -nologo -v q stubs/eco/client/eco.vbproj
 dotnet build -nologo -v q tests/EcoDresserver.Tests.vbproj
+for out in src tests; do
+  dotnet build -nologo -v q stubs/EcoDresser/EcoDresser.vbproj -o $out/bin/Debug/net48/EcoDresser
+done
 mkdir -p tests/TestResults
 cd tests/bin/Debug/net48
 xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
