@@ -52,6 +52,7 @@ Public Class WarehouseForm
                 csvFile = IO.Path.Combine(WHFolderfTextBox.Text, Wh(i).Text)
                 IL(i).Clear()
                 IL(i).LoadFile(csvFile)
+                theApp.m_Config.m_Warehouse(i) = Wh(i).Text
             End If
         Next
 

@@ -56,6 +56,26 @@ Public Module TestApp
         WaitFor(Function() GetSession(client.m_Account) Is Nothing)
     End Sub
 
+    ''' <summary>Runs action with a connected client and the main window open</summary>
+    Public Sub WithClient(ByVal name As String, ByVal action As Action(Of EcoClient, MainForm))
+        Dim client = Connect(name)
+        Dim main As New MainForm
+        main.Show()
+        Try
+            action(client, main)
+        Finally
+            main.Dispose()
+            Disconnect(client)
+        End Try
+    End Sub
+
+    ''' <summary>Reads the client's game packets until each opcode has come, in this order</summary>
+    Public Sub Expect(ByVal client As EcoClient, ByVal ParamArray ops() As Short)
+        For Each op In ops
+            Assert.True(client.m_Game.ReceiveUntil(op) IsNot Nothing, "no " & Hex(op))
+        Next
+    End Sub
+
     Public Sub WaitFor(ByVal condition As Func(Of Boolean))
         Dim limit As Date = Now.AddSeconds(10)
         While Not condition()
