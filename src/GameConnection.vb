@@ -771,6 +771,7 @@ L_NOT_FG:
         pw.WB(0)
         pw.WD(Target)
         pw.WD(0)
+        Response(pw)
         Write_r05dc(pw)
         Response(pw)
     End Sub
@@ -1336,7 +1337,7 @@ L_NOT_FG:
             If Target1 = m_Character.m_InstanceId Then
                 If m_Character.m_IsMetamorphose OrElse (m_Partner IsNot Nothing) Then
                     '変身解除
-                    Metamorphose(pw, Target1, ItemID, m_Partner.m_EquipLooks(0))
+                    Metamorphose(pw, Target1, ItemID, If(m_Partner Is Nothing, 0, m_Partner.m_EquipLooks(0)))
                     Return
                 End If
             End If
