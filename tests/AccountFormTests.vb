@@ -2,9 +2,7 @@ Public Class AccountFormTests
 
     <Fact>
     Public Sub NewAccountIsSavedAndSelected()
-        TestApp.Start()
-        Dim main As New MainForm
-        main.Show()
+        Dim main = OpenMain("")
         WithDialogs(Sub() main.NewToolStripMenuItem.PerformClick(),
                     Sub(f)
                         CType(f, AccountForm).NameTextBox.Text = "newacc"

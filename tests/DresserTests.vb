@@ -21,14 +21,6 @@ Public Class DresserTests
         Marshal.FreeHGlobal(p)
     End Sub
 
-    Private Shared Function OpenMain(ByVal account As String) As MainForm
-        TestApp.Start()
-        Dim main As New MainForm
-        main.Show()
-        main.AccNameComboBox.SelectedIndex = Math.Max(0, main.AccNameComboBox.Items.IndexOf(account))
-        Return main
-    End Function
-
     Private Shared Function WaitExport() As String
         WaitFor(Function() IO.File.Exists(Received) AndAlso IO.File.ReadAllText(Received).Contains("</EcoDresserExp>"))
         Return IO.File.ReadAllText(Received)

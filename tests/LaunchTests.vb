@@ -1,13 +1,5 @@
 Public Class LaunchTests
 
-    Private Shared Function OpenMain(ByVal account As String) As MainForm
-        TestApp.Start()
-        Dim main As New MainForm
-        main.Show()
-        main.AccNameComboBox.SelectedIndex = Math.Max(0, main.AccNameComboBox.Items.IndexOf(account))
-        Return main
-    End Function
-
     <Fact>
     Public Sub EcoStartRunsTheClientIntoItsMap()
         NewAccount("launch1")

@@ -169,9 +169,7 @@ Public Class MenuTests
         acc.m_Character(1).face = 4
         Dim file As String = IO.Path.Combine(theApp.m_Config.GetSubFolder(Config.SubFolder_E.Account), "menu7.xml")
         Account.Serialize(file, acc)
-        Dim main As New MainForm
-        main.Show()
-        main.AccNameComboBox.SelectedIndex = main.AccNameComboBox.Items.IndexOf("menu7")
+        Dim main = OpenMain("menu7")
         Dim edit = Sub(f As Form)
                        Dim c = CType(f, CharaEditForm)
                        GetType(CharaEditForm).GetMethod("SelChara2Label_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {Nothing, Nothing})

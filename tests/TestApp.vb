@@ -56,11 +56,19 @@ Public Module TestApp
         WaitFor(Function() GetSession(client.m_Account) Is Nothing)
     End Sub
 
+    ''' <summary>The main window, with the account chosen in its list ("" for none)</summary>
+    Public Function OpenMain(ByVal account As String) As MainForm
+        Start()
+        Dim main As New MainForm
+        main.Show()
+        main.AccNameComboBox.SelectedIndex = Math.Max(0, main.AccNameComboBox.Items.IndexOf(account))
+        Return main
+    End Function
+
     ''' <summary>Runs action with a connected client and the main window open</summary>
     Public Sub WithClient(ByVal name As String, ByVal action As Action(Of EcoClient, MainForm))
         Dim client = Connect(name)
-        Dim main As New MainForm
-        main.Show()
+        Dim main = OpenMain("")
         Try
             action(client, main)
         Finally
