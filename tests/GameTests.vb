@@ -56,7 +56,7 @@ Public Class GameTests
                                  Expect(client, 51)
                                  Send(client, 30)
                                  Assert.Null(client.m_Game.ReceiveUntil(-1))
-                                 Assert.Null(GetSession("game10").GetGameConnection())
+                                 WaitFor(Function() GetSession("game10").GetGameConnection() Is Nothing)
                              End Sub)
     End Sub
 
