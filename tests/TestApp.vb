@@ -44,10 +44,15 @@ Public Module TestApp
     End Function
 
     Public Function GetSession(ByVal name As String) As Session
-        For i As Integer = 0 To theApp.m_Sessions.GetCount() - 1
-            Dim s As Session = theApp.m_Sessions.GetSession(i)
-            If s IsNot Nothing AndAlso s.GetAccount().Name = name Then Return s
-        Next
+        Try
+            For i As Integer = 0 To theApp.m_Sessions.GetCount() - 1
+                Dim s As Session = theApp.m_Sessions.GetSession(i)
+                If s IsNot Nothing AndAlso s.GetAccount().Name = name Then Return s
+            Next
+        Catch ex As ArgumentOutOfRangeException
+            ' a session ended on the server's thread meanwhile
+            Return GetSession(name)
+        End Try
         Return Nothing
     End Function
 
