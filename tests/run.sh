@@ -15,12 +15,19 @@ for out in src tests; do
 done
 mkdir -p tests/TestResults
 cd tests/bin/Debug/net48
-# A display of our own, up before the tests start.
+# A display of our own, accepting connections before the tests start.
 n=90
-while [ -e /tmp/.X11-unix/X$n ] || [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
-Xvfb :$n -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 &
-xvfb=$!
+while :; do
+  while [ -e /tmp/.X11-unix/X$n ] || [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
+  Xvfb :$n -screen 0 1280x1024x24 -nolisten tcp -noreset >../../../TestResults/xvfb.log 2>&1 &
+  xvfb=$!
+  for i in $(seq 100); do
+    python3 -c "import socket; socket.socket(socket.AF_UNIX).connect('/tmp/.X11-unix/X$n')" 2>/dev/null && break 2
+    kill -0 $xvfb 2>/dev/null || break
+    sleep 0.1
+  done
+  kill $xvfb 2>/dev/null; n=$((n + 1))
+done
 trap 'kill $xvfb 2>/dev/null' EXIT
-for i in $(seq 100); do [ -e /tmp/.X11-unix/X$n ] && break; sleep 0.1; done
 DISPLAY=:$n mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   EcoDresserver.Tests.dll -noshadow -parallel none -xml ../../../TestResults/results.xml
