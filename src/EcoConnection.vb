@@ -186,7 +186,7 @@ Public MustInherit Class EcoConnection
         Dim name As String = pr.ReadTSTR()
         Dim password As String = pr.ReadTSTR()
         Dim path As String = IO.Path.Combine(theApp.m_Config.GetSubFolder(Config.SubFolder_E.Account), name & ".xml")
-        If name = "" OrElse Not File.Exists(path) Then Return -1
+        If Not File.Exists(path) Then Return -1
         m_Account = Account.Deserialize(path)
         If m_Account Is Nothing Then Return -1
         Return 0
