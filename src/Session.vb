@@ -181,10 +181,10 @@ Public Class SessionList
 
 
     ''' <summary>
-    ''' Closes connections but leaves every session in the list.
+    ''' Walks the list from its end: LoginConnection.CloseConnection removes each session from it.
     ''' </summary>
     Public Sub CloseAllSession()
-        For i = 0 To m_SessionList.Count - 1 Step 1
+        For i = m_SessionList.Count - 1 To 0 Step -1
             m_SessionList(i).CloseSession()
         Next
     End Sub

@@ -40,15 +40,17 @@ Public Class LaunchTests
 
     <Fact>
     Public Sub ClosingTheMainWindowEndsTheSessionsAndSavesTheConfig()
-        Dim client = Connect("close1")
+        Dim clients = {Connect("close1"), Connect("close2")}
         Dim main = OpenMain("")
         Dim config As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Config.xml")
         IO.File.Delete(config)
         main.Close()
         Try
-            Assert.Null(client.m_Game.ReceiveUntil(-1))
+            For Each client In clients
+                Assert.Null(client.m_Game.ReceiveUntil(-1))
+                Assert.Null(GetSession(client.m_Account))
+            Next
             Assert.True(IO.File.Exists(config))
-            Assert.Null(GetSession("close1"))
         Finally
             Assert.True(theApp.Start())
         End Try
