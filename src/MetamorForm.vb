@@ -16,9 +16,9 @@ Public Class MetamorForm
             End If
         Next
         m_AllSpecID = AllSpecID.ToArray()
+        Me.GroupComboBox.Items.Add(GROUP_NAME_00)
         Me.GroupComboBox.Items.AddRange(m_AllSpecID)
-        ' This raises SelectedIndexChanged, which fills the partner list. It throws if no group is
-        ' left.
+        ' This raises SelectedIndexChanged, which fills the partner list.
         Me.GroupComboBox.SelectedIndex = 0
 
         Me.OKButton.Enabled = (Me.m_Session IsNot Nothing)

@@ -79,9 +79,14 @@ Public Class MenuTests
     Public Sub MetamorphoseTurnsIntoThePartnersMonster()
         WithClient("menu4", Sub(client, main)
                                 Dim ids As List(Of String) = Nothing
+                                Dim lists As New List(Of String)
                                 Dim texts = WithDialogs(Sub() main.MetamorToolStripMenuItem.PerformClick(),
                                             Sub(f)
                                                 Dim m = CType(f, MetamorForm)
+                                                Dim listed = Function() m.GroupComboBox.Text & ": " & String.Join(" ", m.ParnerListBox.Items.Cast(Of CsvItem).Select(Function(x) x.m_ItemID))
+                                                lists.Add(listed())
+                                                m.GroupComboBox.SelectedItem = "ネコマタ"
+                                                lists.Add(listed())
                                                 m.OKButton.PerformClick()
                                                 m.ParnerListBox.SelectedIndex = 0
                                                 m.OKButton.PerformClick()
@@ -90,6 +95,7 @@ Public Class MenuTests
                                                 f.Close()
                                             End Sub)
                                 Assert.Equal({"パートナーを選択してください。"}, texts)
+                                Assert.Equal({"(すべて): 10050100 10050300 10050400", "ネコマタ: 10050100 10050300"}, lists)
                                 Expect(client, &H1389, &H20D)
                                 Assert.Equal(10010100, GetSession("menu4").GetSelectedCharacter().m_EquipLooks(0))
                                 Assert.Equal({"113", "700", "800"}, ids)
