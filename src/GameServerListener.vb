@@ -21,14 +21,18 @@ Public Class GameServerListener
 
         Dim Connection As GameConnection
         Connection = New GameConnection(WorkSocket, AddressOf DoLoginCallback)
-        m_ConnectionList.Add(Connection)
+        SyncLock m_ConnectionList
+            m_ConnectionList.Add(Connection)
+        End SyncLock
 
-        Server.m_GameServer.BeginAcceptTcpClient(AddressOf DoAcceptSocketCallback, Server)
+        Server.m_GameServer.BeginAcceptSocket(AddressOf DoAcceptSocketCallback, Server)
     End Sub
 
     Public Shared Sub DoLoginCallback(ByVal ar As System.IAsyncResult)
         Dim Connection As GameConnection = ar.AsyncState
-        m_ConnectionList.Remove(Connection)
+        SyncLock m_ConnectionList
+            m_ConnectionList.Remove(Connection)
+        End SyncLock
         EcoDresserverGlobal.theApp.m_Sessions.AddMapConnection(Connection)
     End Sub
 

@@ -26,14 +26,18 @@ Public Class LoginServerListener
         Dim sock As Net.Sockets.Socket = par.m_LoginServer.EndAcceptSocket(ar)
 
         Dim conm = New LoginConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
-        m_ConnectionList.Add(conm)
+        SyncLock m_ConnectionList
+            m_ConnectionList.Add(conm)
+        End SyncLock
 
-        par.m_LoginServer.BeginAcceptTcpClient(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
+        par.m_LoginServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
     End Sub
 
     Public Shared Sub DoLoginCallback(ar As IAsyncResult)
         Dim par As LoginConnection = CType(ar.AsyncState, LoginConnection)
-        m_ConnectionList.Remove(par)
+        SyncLock m_ConnectionList
+            m_ConnectionList.Remove(par)
+        End SyncLock
         EcoDresserverGlobal.theApp.m_Sessions.CreateSession(par)
     End Sub
 

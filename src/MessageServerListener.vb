@@ -24,14 +24,18 @@ Public Class MessageServerListener
         Dim sock As Net.Sockets.Socket = par.m_MessageServer.EndAcceptSocket(ar)
 
         Dim conm = New MessageConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
-        m_ConnectionList.Add(conm)
+        SyncLock m_ConnectionList
+            m_ConnectionList.Add(conm)
+        End SyncLock
 
-        par.m_MessageServer.BeginAcceptTcpClient(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
+        par.m_MessageServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
     End Sub
 
     Public Shared Sub DoLoginCallback(ar As IAsyncResult)
         Dim par As MessageConnection = CType(ar.AsyncState, MessageConnection)
-        m_ConnectionList.Remove(par)
+        SyncLock m_ConnectionList
+            m_ConnectionList.Remove(par)
+        End SyncLock
         EcoDresserverGlobal.theApp.m_Sessions.AddMessageConnection(par)
     End Sub
 
