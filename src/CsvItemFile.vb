@@ -215,8 +215,8 @@ Public Class CsvItemFile
                         .m_TwoHandMotion = ConvertShort(ReadBuff(CSVPOS_2HMOTION))
                     }
 
-                    CsvItemFile.m_Items.Add(CsvItem)
                     CsvItemFile.m_Dict.Add(ID, CsvItem)
+                    CsvItemFile.m_Items.Add(CsvItem)
 
                 End If
 

@@ -62,8 +62,8 @@ Public Class CsvPartnerInfoFile
 
                     Dim CsvPartnerInfo = New CsvPartnerInfo(PartnerID, Name)
 
-                    CsvPartnerInfoFile.m_PatnerList.Add(CsvPartnerInfo)
                     CsvPartnerInfoFile.m_Dict.Add(PartnerID, CsvPartnerInfo)
+                    CsvPartnerInfoFile.m_PatnerList.Add(CsvPartnerInfo)
                 End If
             Catch ex As System.Exception
             End Try

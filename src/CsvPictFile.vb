@@ -49,8 +49,8 @@ Public Class CsvPictFile
 
                     Dim CsvPict = New CsvPict(PictID, Name, Attr0)
 
-                    CsvPictFile.m_PictList.Add(CsvPict)
                     CsvPictFile.m_Dict.Add(PictID, CsvPict)
+                    CsvPictFile.m_PictList.Add(CsvPict)
                 End If
             Catch ex As System.Exception
             End Try

@@ -111,9 +111,8 @@ Public Class GardenForm
                         MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then Return
 
                     manager.Deserialize(filename)
-                    ' This runs only if Deserialize returns without throwing, and it stores the
-                    ' full combined path.
-                    manager.m_Filename = filename
+                    ' The bare file name, as Create stores it and the file list compares it.
+                    manager.m_Filename = Path.GetFileName(filename)
                 Else
                     MessageBox.Show("ファイルが存在しません。", "情報", _
                             MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -46,11 +46,11 @@ Public Class MapForm
             Return
         End If
         ' Search starts just after the current selection and wraps to the top. With 10 items and
-        ' item 8 selected, sidx 9 meets eidx and restarts at 0, so the first loop scans every item
-        ' and the second scans none.
+        ' item 9 selected, sidx 10 passes eidx and restarts at 0, so the first loop scans every
+        ' item and the second scans none.
         Dim sidx As Integer = MapListBox.SelectedIndex + 1
         Dim eidx As Integer = MapListBox.Items.Count - 1
-        If sidx >= eidx Then
+        If sidx > eidx Then
             sidx = 0
         End If
 

@@ -101,6 +101,7 @@ Public Class Session
         m_FGItemID = 0
         m_FGMapID = 0
         m_FGHouseMapID = 0
+        m_FGSkillObjID = 0
         m_MenuID = 0
     End Sub
 

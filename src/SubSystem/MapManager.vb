@@ -31,8 +31,8 @@ Namespace SubSystem
                                 AltID = CInt(CSVData(CSVPOS_ALTMAPID))
                             End If
                             Dim newMap As New Map(ID, Name, AltID)
-                            m.m_Items.Add(newMap)
                             m.m_Dict.Add(ID, newMap)
+                            m.m_Items.Add(newMap)
                         End If
                     Catch ex As Exception
 
