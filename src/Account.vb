@@ -44,9 +44,9 @@ Public Class Account
 
             ' Backward compatibility
             For i = 0 To 3
-                ' Equip arrays from older files shorter than 13 are grown to 14 slots (0 To 13);
+                ' Equip arrays from older files shorter than 14 are grown to 14 slots (0 To 13);
                 ' existing entries are kept and the new ones are 0.
-                If result.m_Character(i).Equip.Length < 13 Then
+                If result.m_Character(i).Equip.Length < 14 Then
                     ReDim Preserve result.m_Character(i).Equip(0 To 13)
                 End If
             Next

@@ -243,7 +243,7 @@ Partial Public Class MainForm
         End If
 
         ' Only session 0 is shown and driven, and MovePartner runs on every tick while it has a
-        ' game connection.
+        ' game connection and a selected character.
         If theApp.m_Sessions.GetCount = 0 Then
             Return
         End If
@@ -254,7 +254,7 @@ Partial Public Class MainForm
 
         Dim gc As GameConnection = session.GetGameConnection
 
-        If gc IsNot Nothing Then
+        If gc IsNot Nothing AndAlso session.GetSelectedCharacter IsNot Nothing Then
             Dim pos As Point = gc.m_Location
             Dim chara As Character = session.GetSelectedCharacter
             Dim locText As String = String.Format("( {0}, {1}, {2} )", pos.X, pos.Y, gc.m_Dir)

@@ -87,21 +87,21 @@ Public Class TestClientForm
         svkey = New BigInteger(tmp)
 
         k.PubSrvKeySize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(theApp.m_RecieveBuffer, 269))
-        ' The key text is copied into tmp, so it may not exceed tmp's length.
-        If k.PubSrvKeySize < 0 OrElse k.PubSrvKeySize > tmp.Length OrElse k.PubSrvKeySize > bytesRead - 273 Then
+        If k.PubSrvKeySize < 0 OrElse k.PubSrvKeySize > bytesRead - 273 Then
             theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
             Return
         End If
-        Array.Copy(theApp.m_RecieveBuffer, 273, tmp, 0, k.PubSrvKeySize)
-        k.PubSrvKey = System.Text.Encoding.ASCII.GetString(tmp)
+        k.PubSrvKey = System.Text.Encoding.ASCII.GetString(theApp.m_RecieveBuffer, 273, k.PubSrvKeySize)
         tmp = theApp.Text2ByteArray(k.PubSrvKey)
-        ' At least 256 bytes, i.e. 512 hex characters, are needed.
-        If tmp.Length < 256 Then
+        ' The key is as long as the prime: PrimeSize hex characters, i.e. PrimeSize / 2 bytes.
+        If tmp.Length < k.PrimeSize \ 2 Then
             theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
             Return
         End If
-        Array.Reverse(tmp, 0, 256)
+        Array.Reverse(tmp)
         theApp.MessageTextBox.Invoke(stCallback, {"SrvPub:" + k.PubSrvKey + vbNewLine})
+        ' A zero byte on top, as for the prime, so the key never reads as negative.
+        ReDim Preserve tmp(tmp.Length)
         svpub = New BigInteger(tmp)
 
 #End Region

@@ -31,7 +31,10 @@ Public Class ConnectionTests
 
     <Fact>
     Public Sub MessageServerServesTheAccountsSlots()
-        NewAccount("msg1")
+        ' an older account file, whose slot 1 has 13 equipment entries
+        Dim acc = NewAccount("msg1")
+        acc.m_Character(1).Equip = New Integer(12) {}
+        Account.Serialize(IO.Path.Combine(theApp.m_Config.GetSubFolder(Config.SubFolder_E.Account), "msg1.xml"), acc)
         Dim client As New EcoClient("msg1", "pw")
         client.LoginToLoginServer("127.0.0.1", 12200)
         client.m_Message = New EcoClientConnection("127.0.0.1", 12000)
@@ -73,6 +76,22 @@ Public Class ConnectionTests
         Assert.Equal(0, client.LoginToGameServer())
         WaitFor(Function() GetSession("game1").GetGameConnection() IsNot Nothing)
         Disconnect(client)
+
+        ' no character selected: the main window's timer passes the session by
+        NewAccount("game2")
+        client = New EcoClient("game2", "pw")
+        client.LoginToLoginServer("127.0.0.1", 12200)
+        client.LoginToMessageServer("127.0.0.1", 12000)
+        Assert.Equal(0, client.LoginToGameServer())
+        WaitFor(Function() GetSession("game2").GetGameConnection() IsNot Nothing)
+        Assert.Same(GetSession("game2"), theApp.m_Sessions.GetSession(0))
+        Dim main = OpenMain("")
+        Try
+            GetType(MainForm).GetMethod("Timer1_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, {Nothing, Nothing})
+        Finally
+            main.Dispose()
+            Disconnect(client)
+        End Try
     End Sub
 
     <Fact>
@@ -86,5 +105,40 @@ Public Class ConnectionTests
         client.m_Game.Send(pw)
         Assert.NotNull(client.m_Game.ReceiveUntil(29))
         Disconnect(client)
+    End Sub
+
+    <Fact>
+    Public Sub TestClientReadsTheServersKey()
+        Dim crypt As New Crypt
+        Dim prime = crypt.GetPrime()
+        Dim hex = Function(v As Numerics.BigInteger)
+                      Dim b() As Byte = v.ToByteArray()
+                      ReDim Preserve b(127)
+                      Array.Reverse(b)
+                      Return crypt.ByteArray2Text(b)
+                  End Function
+        ' a server key whose top bit is set
+        Dim pub = Numerics.BigInteger.ModPow(2, 123456792, prime)
+        Dim key As New LoginPacket.Negotiation_ServerKey With {.GenSize = 1, .Gen = "2", .PrimeSize = 256, .Prime = hex(prime), .PubSrvKeySize = 256, .PubSrvKey = hex(pub)}
+        Dim expected As New Crypt
+        expected.SetShareKey(expected.GetShareKey(pub, 10, prime))
+
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 13000)
+        server.Start()
+        Dim f As New TestClientForm
+        f.Show()
+        Try
+            f.ConnectButton.PerformClick()
+            Using s = server.AcceptSocket()
+                s.Receive(New Byte(7) {})
+                s.Send(key.GetBytes())
+                Dim cryptField = GetType(TestClientForm).GetField("m_Crypt", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                WaitFor(Function() CType(cryptField.GetValue(f), Crypt).GetRijndaelKey() = expected.GetRijndaelKey())
+            End Using
+            Assert.Contains("SrvPub:" & hex(pub), f.MessageTextBox.Text)
+        Finally
+            f.Close()
+            server.Stop()
+        End Try
     End Sub
 End Class
