@@ -824,7 +824,7 @@ L_NOT_FG:
                                ItemID As Integer,
                                Index As Integer, Target As Integer, X As Byte, Y As Byte) As Boolean
         Dim elm = theApp.m_EcoItemFile.GetElement(ItemID)
-        If elm.m_SpecID = "USE" Then
+        If elm IsNot Nothing AndAlso elm.m_SpecID = "USE" Then
             Dim baseElm As CsvItem = Nothing
             If elm.m_EventID = 90000752 Then
                 baseElm = theApp.m_EcoItemFile.GetElement(elm.m_PartnerID)
@@ -992,7 +992,7 @@ L_NOT_FG:
         Dim TargetSlot = m_Character.m_Items.FindByIndex(FC)
 
         If TargetSlot IsNot Nothing Then
-            If m_Character.m_Items.CheckAddItem(TargetSlot.m_ItemID, TargetSlot.m_Count) Then
+            If TargetWarehouse.CheckAddItem(TargetSlot.m_ItemID, TargetSlot.m_Count) Then
                 m_Character.m_Items.Remove(TargetSlot)
 
 
@@ -1000,16 +1000,21 @@ L_NOT_FG:
                 Dim StackList() As Item = Nothing
                 TargetWarehouse.AddItem(TargetSlot, UpGrade, StackList)
 
+                For Each it In UpGrade.Concat(StackList)
+                    it.Write_r09F8(pw)
+                    Response(pw)
+                Next
+
+                Write_r09ce(pw, FC)
+
+                pw.Init(2557)
+                pw.WD(0) '*idx
+                Response(pw)
+            Else
+                pw.Init(2557)
+                pw.WD(-5)
+                Response(pw)
             End If
-
-            TargetSlot.Write_r09F8(pw)
-            Response(pw)
-
-            Write_r09ce(pw, FC)
-
-            pw.Init(2557)
-            pw.WD(0) '*idx
-            Response(pw)
 
         End If
 

@@ -148,6 +148,8 @@ Public Class GameTests
 
                                  UseItem(client, 30004300)
                                  Assert.Equal(-1, client.m_Game.ReceiveUntil(2501).ReadInt32())
+                                 UseItem(client, 60156400)
+                                 Assert.Equal(-1, client.m_Game.ReceiveUntil(2501).ReadInt32())
                              End Sub)
     End Sub
 
@@ -191,10 +193,20 @@ Public Class GameTests
                                  Assert.Empty(gc.m_Warehouse1)
 
                                  Send(client, 2556, Sub(pw) pw.WD(IndexOf(client, 50020100)).WW(1))
-                                 Expect(client, 2552, 2510, 2557)
+                                 Dim r = client.m_Game.ReceiveUntil(2552)
+                                 r.ReadByte()
+                                 Expect(client, 2510, 2557)
                                  Assert.Equal(50020100, gc.m_Warehouse1(0).m_ItemID)
+                                 Assert.Equal(gc.m_Warehouse1(0).m_Index, r.ReadInt32())
 
                                  Dim c = Chara(client)
+                                 While gc.m_Warehouse1.Count < 300
+                                     gc.m_Warehouse1.AddItem(50020100)
+                                 End While
+                                 Dim potion As Integer = IndexOf(client, 31100300)
+                                 Send(client, 2556, Sub(pw) pw.WD(potion).WW(1))
+                                 Assert.Equal(-5, client.m_Game.ReceiveUntil(2557).ReadInt32())
+                                 Assert.NotNull(c.GetIndexedItem(potion))
                                  While c.m_Items.Count < 100
                                      c.m_Items.AddItem(50020100)
                                  End While
