@@ -241,7 +241,7 @@ Public Class ItemList
             While Not sr.EndOfData
                 Dim s = sr.ReadFields()
                 Dim itemid As Integer
-                If s(0).Length = 8 And Count <= m_MaxCount AndAlso Int32.TryParse(s(0), itemid) Then  '   IDは8桁表記
+                If s(0).Length = 8 And Count < m_MaxCount AndAlso Int32.TryParse(s(0), itemid) Then  '   IDは8桁表記
                     Dim aIt = AddItem(itemid)
                     Dim itemCount As Integer = 1
                     ' The second field sets the count only for stackable items, capped at 999.
@@ -279,7 +279,7 @@ Public Class ItemList
             For Each e In Me
                 If Not BodyOnly OrElse (e.m_StoragePos = StoragePos.SP_Body) Then
                     ' Keeps the ID field at least 8 characters, the width LoadFile requires.
-                    sb.Append(e.m_ItemID.ToString().PadRight(8, "0"c))
+                    sb.Append(e.m_ItemID.ToString().PadLeft(8, "0"c))
                     sb.Append(vbTab)    '   欧米の場合はカンマ
                     sb.Append(e.m_Count.ToString())
                     sb.Append(vbTab)    '   欧米の場合はカンマ

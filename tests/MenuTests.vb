@@ -31,7 +31,7 @@ Public Class MenuTests
     Public Sub WarehouseLoadsTheChosenFilesAndOpensInTheClient()
         TestApp.Start()
         Dim folder As String = theApp.m_Config.GetSubFolder(Config.SubFolder_E.Warehouse)
-        IO.File.WriteAllText(IO.Path.Combine(folder, "wh1.txt"), "30004300" & vbTab & "5" & vbCrLf & "10022700" & vbTab & "1" & vbCrLf)
+        IO.File.WriteAllText(IO.Path.Combine(folder, "wh1.txt"), "30004300" & vbTab & "5" & vbCrLf & String.Concat(Enumerable.Repeat("10022700" & vbTab & "1" & vbCrLf, 300)))
         WithClient("menu2", Sub(client, main)
                                 WithDialogs(Sub() main.WarehouseToolStripMenuItem.PerformClick(),
                                             Sub(f)
@@ -41,6 +41,7 @@ Public Class MenuTests
                                             End Sub)
                                 Expect(client, 1500, 1528, 1519, 2550, 2552, 2552, 2553)
                                 Assert.Equal("wh1.txt", theApp.m_Config.m_Warehouse(0))
+                                Assert.Equal(300, GetSession("menu2").GetGameConnection().m_Warehouse1.Count)
                                 Dim again As New WarehouseForm
                                 again.Show()
                                 Assert.Equal("wh1.txt", again.Wh1ComboBox.Text)

@@ -86,7 +86,7 @@ Namespace SubSystem
                     Y = br.ReadInt16
                     Unk = br.ReadInt16
                     If (eefv = 2) Then br.ReadInt32()
-                    warp = New EEF(ID, Name, Assign, Color)
+                    warp = New EEF(ID, Name, X, Y)
                     m_Effs.Add(warp)
                 Next
                 m_EFFLoaded = True

@@ -175,9 +175,9 @@ Namespace SubSystem
             ' that order, selecting the first when any exist.
             Dim dsize As Integer = SearchAnimW(AttrID)
 
-            ' ReDim takes an upper bound, so the buffer holds dsize + 1 bytes. The text is decoded
-            ' as UTF-16 little-endian.
-            ReDim m_Data(dsize)
+            ' ReDim takes an upper bound, so the buffer holds exactly dsize bytes. The text is
+            ' decoded as UTF-16 little-endian.
+            ReDim m_Data(dsize - 1)
             GetReadBuffer(m_Data, dsize)
             Dim enc As Encoding = Encoding.Unicode
             Dim str As String = enc.GetString(m_Data)
