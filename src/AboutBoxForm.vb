@@ -4,7 +4,7 @@ Partial Public NotInheritable Class AboutBoxForm
     ''' The caption falls back to the assembly name without extension when no title is set, so it
     ''' never shows only the fixed prefix.
     ''' </summary>
-    Private Sub AboutBox1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub AboutBoxForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim title As String
         ' アプリケーションのタイトルを設定する
         If My.Application.Info.Title <> "" Then

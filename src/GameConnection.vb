@@ -201,11 +201,11 @@ L_NOT_FG:
     End Sub
 
     Public Function Proc_s05f7_FG(MenuIndex As Byte, pw As PacketWriter) As Boolean
-        Dim ItemID As Integer = m_Session.m_MenuID
-        Dim Item1 As Integer = 0
-        Dim Item2 As Short = 0
-        Dim Item3 As Short = 0
-        Select Case ItemID
+        Dim MenuID As Integer = m_Session.m_MenuID
+        Dim InstanceID As Integer = 0
+        Dim Motion1 As Short = 0
+        Dim Motion2 As Short = 0
+        Select Case MenuID
 
             Case 10000313  'フレの飛空庭
                 Select Case MenuIndex
@@ -336,10 +336,10 @@ L_NOT_FG:
                     Response(pw)
                     Macro_SimpleNPCTalk(pw, msg)
 
-                    theApp.GetGardenManager.GetMenuData((MenuIndex = 1), Item1, Item2, Item3)
+                    theApp.GetGardenManager.GetMenuData((MenuIndex = 1), InstanceID, Motion1, Motion2)
 
                     pw.Init(7176)
-                    pw.WD(Item1).WW(Item2).WW(Item3).WD(0)
+                    pw.WD(InstanceID).WW(Motion1).WW(Motion2).WD(0)
                     Response(pw)
 
                     Write_r05dd(pw)
@@ -438,19 +438,19 @@ L_NOT_FG:
     End Sub
 
     Private Sub Proc_s1c02_FG(pr As PacketReader, pw As PacketWriter)
-        Dim Direction(5) As Short
+        Dim LocRot(5) As Short
         Dim FC As Integer = pr.ReadInt32
-        Direction(0) = pr.ReadInt16
-        Direction(1) = pr.ReadInt16
-        Direction(2) = pr.ReadInt16
-        Direction(3) = pr.ReadInt16
-        Direction(4) = pr.ReadInt16
-        Direction(5) = pr.ReadInt16
+        LocRot(0) = pr.ReadInt16
+        LocRot(1) = pr.ReadInt16
+        LocRot(2) = pr.ReadInt16
+        LocRot(3) = pr.ReadInt16
+        LocRot(4) = pr.ReadInt16
+        LocRot(5) = pr.ReadInt16
         Dim Origin = m_Character.m_Items.FindByIndex(FC)
         Dim OriginEle = theApp.m_ItemManager.GetElement(Origin.m_ItemID)
         Dim target = CType(Origin.Clone, Item)
         target.m_Count = 1
-        Dim Ref = theApp.m_GardenManager.PutFurniture(m_Session.MapIsFGRoom, target, Direction)
+        Dim Ref = theApp.m_GardenManager.PutFurniture(m_Session.MapIsFGRoom, target, LocRot)
 
         Origin.m_Count -= 1
         If Origin.m_Count = 0 Then
@@ -468,7 +468,7 @@ L_NOT_FG:
         pw.WD(Ref.FurnitureItem.m_Looks)
         pw.WB(0)
         For i = 0 To 5
-            pw.WW(Direction(i))
+            pw.WW(LocRot(i))
         Next
         pw.WW(Ref.MotionID)
         pw.WriteTZSTR(OriginEle.m_Name)
@@ -483,7 +483,7 @@ L_NOT_FG:
         Dim FC As Integer = pr.ReadInt32
 
         'container size ok/ng
-        If m_Character.m_Items.Count >= WH_LOC_TAB2 Then Return
+        If m_Character.m_Items.Count >= 100 Then Return
 
         Dim target = Garden.RemoveFurniture(m_Session.MapIsFGRoom, FC)
 
@@ -517,25 +517,25 @@ L_NOT_FG:
     End Sub
 
     Private Sub Proc_s1c11_FG(pr As PacketReader, pw As PacketWriter)
-        Dim Direction(5) As Short
+        Dim LocRot(5) As Short
         Dim FC As Integer = pr.ReadInt32
-        Direction(0) = pr.ReadInt16
-        Direction(1) = pr.ReadInt16
-        Direction(2) = pr.ReadInt16
-        Direction(3) = pr.ReadInt16
-        Direction(4) = pr.ReadInt16
-        Direction(5) = pr.ReadInt16
+        LocRot(0) = pr.ReadInt16
+        LocRot(1) = pr.ReadInt16
+        LocRot(2) = pr.ReadInt16
+        LocRot(3) = pr.ReadInt16
+        LocRot(4) = pr.ReadInt16
+        LocRot(5) = pr.ReadInt16
 
 
-        theApp.m_GardenManager.MoveFurniture(m_Session.MapIsFGRoom, FC, Direction)
+        theApp.m_GardenManager.MoveFurniture(m_Session.MapIsFGRoom, FC, LocRot)
         pw.Init(7186)
         pw.WD(FC)
-        pw.WW(Direction(0))
-        pw.WW(Direction(1))
-        pw.WW(Direction(2))
-        pw.WW(Direction(3))
-        pw.WW(Direction(4))
-        pw.WW(Direction(5))
+        pw.WW(LocRot(0))
+        pw.WW(LocRot(1))
+        pw.WW(LocRot(2))
+        pw.WW(LocRot(3))
+        pw.WW(LocRot(4))
+        pw.WW(LocRot(5))
         Response(pw)
     End Sub
 
@@ -1227,13 +1227,13 @@ L_NOT_FG:
 
     Public Sub Proc_s121b(pr As PacketReader, pw As PacketWriter)
         Dim Act As Short = pr.ReadInt16
-        Dim Loop_r4 As Byte = pr.ReadByte
+        Dim LoopFlag As Byte = pr.ReadByte
         If Not (m_Partner Is Nothing) Then
-            m_Partner.Write_r121c(pw, Act, Loop_r4)
+            m_Partner.Write_r121c(pw, Act, LoopFlag)
             Response(pw)
         End If
 
-        m_Character.Write_r121c(pw, Act, Loop_r4)
+        m_Character.Write_r121c(pw, Act, LoopFlag)
 
         Response(pw)
 
@@ -1251,7 +1251,7 @@ L_NOT_FG:
         Else
             'Echo
             If Not (m_Partner Is Nothing) Then
-                m_Partner.Write_r121c(pw, Act, Loop_r4)
+                m_Partner.Write_r121c(pw, Act, LoopFlag)
                 Response(pw)
             End If
         End If
@@ -1331,24 +1331,24 @@ L_NOT_FG:
     End Sub
 
     Public Sub Proc_s1387(pr As PacketReader, pw As PacketWriter)
-        Dim ItemID As Short = pr.ReadInt16
+        Dim SkillID As Short = pr.ReadInt16
         Dim Target1 As Integer = pr.ReadInt32
         Dim Target2 As Short = pr.ReadInt16
         Dim Target3 As Byte = pr.ReadByte
         Dim Target4 As Short = pr.ReadInt16
 
-        If ItemID = 2443 Then
+        If SkillID = 2443 Then
             '変身
             If Target1 = m_Character.m_InstanceId Then
                 If m_Character.m_IsMetamorphose OrElse (m_Partner IsNot Nothing) Then
                     '変身解除
-                    Metamorphose(pw, Target1, ItemID, If(m_Partner Is Nothing, 0, m_Partner.m_EquipLooks(0)))
+                    Metamorphose(pw, Target1, SkillID, If(m_Partner Is Nothing, 0, m_Partner.m_EquipLooks(0)))
                     Return
                 End If
             End If
 
             pw.Init(5001)
-            pw.WriteShort(ItemID)
+            pw.WriteShort(SkillID)
             pw.WriteByte(&H1F)
             pw.Write(Target1)
             pw.Write(-1)
@@ -1421,7 +1421,7 @@ L_NOT_FG:
         Dim CheckedItem As Boolean = True
 
         For Each Check As Item In m_Character.m_Items
-            If Check.m_StoragePos >= Item.StoragePos.SP_EqStt AndAlso Check.m_StoragePos <= Item.StoragePos.SP_EqWDLact2 Then
+            If Check.m_StoragePos >= Item.StoragePos.SP_EquipFirst AndAlso Check.m_StoragePos <= Item.StoragePos.SP_EquipLast Then
 
                 Dim AssignedEqItemElm = theApp.m_ItemManager.GetElement(Check.m_ItemID)
 
@@ -1872,18 +1872,18 @@ L_NOT_FG:
     End Sub
 
     Public Sub Proc_s09c4(pr As PacketReader, pw As PacketWriter)
-        Dim TragetItemInstanceID As Integer = pr.ReadInt32
+        Dim TargetItemInstanceID As Integer = pr.ReadInt32
         Dim TargetID As Integer = pr.ReadInt32
         Dim ThisX As Byte = pr.ReadByte
         Dim ThisY As Byte = pr.ReadByte
 
         Dim TargetItem As Item
-        TargetItem = m_Character.GetIndexedItem(TragetItemInstanceID)
+        TargetItem = m_Character.GetIndexedItem(TargetItemInstanceID)
         If TargetItem Is Nothing Then Return
 
-        If Proc_s09c4_FG(pr, pw, TargetItem, TragetItemInstanceID, TargetID, ThisX, ThisY) Then Return
+        If Proc_s09c4_FG(pr, pw, TargetItem, TargetItemInstanceID, TargetID, ThisX, ThisY) Then Return
 
-        If Proc_s09c4_PTN(pr, pw, TargetItem.m_ItemID, TragetItemInstanceID, TargetID, ThisX, ThisY) Then Return
+        If Proc_s09c4_PTN(pr, pw, TargetItem.m_ItemID, TargetItemInstanceID, TargetID, ThisX, ThisY) Then Return
 
 
         pw.Init(2501)
@@ -1978,7 +1978,7 @@ L_NOT_FG:
 
         For Each Check As Item In m_Character.m_Items
 
-            If Check.m_StoragePos >= Item.StoragePos.SP_EqStt AndAlso Check.m_StoragePos <= Item.StoragePos.SP_EqWDLact2 Then
+            If Check.m_StoragePos >= Item.StoragePos.SP_EquipFirst AndAlso Check.m_StoragePos <= Item.StoragePos.SP_EquipLast Then
                 Dim AssignedEqItemElm = theApp.m_ItemManager.GetElement(Check.m_ItemID)
 
                 For Each x In DresserDeleteList
@@ -2032,7 +2032,7 @@ L_NOT_FG:
         Dim TargItem = m_Character.GetIndexedItem(FC)
         If TargItem Is Nothing Then Return
 
-        If TargItem.m_StoragePos >= Item.StoragePos.SP_EqStt AndAlso TargItem.m_StoragePos <= Item.StoragePos.SP_EqWDLact2 Then
+        If TargItem.m_StoragePos >= Item.StoragePos.SP_EquipFirst AndAlso TargItem.m_StoragePos <= Item.StoragePos.SP_EquipLast Then
             Write_r07d1(pw, -11)
             Return
         End If

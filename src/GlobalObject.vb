@@ -241,7 +241,7 @@ Public Class Character
         Me.m_RidePartner = 0
         Me.m_RidePartnerMotion = 0
 
-        Me.m_Items = New ItemList(-1, Item.StoragePos.SP_Zero, 1, 100)
+        Me.m_Items = New ItemList(-1, Item.StoragePos.SP_Body, 1, 100)
     End Sub
 
     ''' <summary>

@@ -15,7 +15,6 @@
         SP_Container = &H0
         Inventory = &H1
         SP_Body = &H2
-        SP_Zero = SP_Body
         SP_Head = &H7
         SP_Head_Accessory = &H8
         SP_Chest_Accessory = &HA
@@ -28,8 +27,8 @@
         SP_Socks = &H11
         SP_Partner = &H12
         SP_Effect = &H13
-        SP_EqStt = SP_Head
-        SP_EqWDLact2 = SP_Effect
+        SP_EquipFirst = SP_Head
+        SP_EquipLast = SP_Effect
         SP_Warehouse13 = 30
         SP_Warehouse1 = SP_Warehouse13
         SP_Warehouse2 = 32

@@ -17,28 +17,28 @@ Public Class LoginServerListener
     End Sub
 
     Public Shared Sub DoAcceptSocketCallback(ar As IAsyncResult)
-        Dim par As LoginServerListener = CType(ar.AsyncState, LoginServerListener)
+        Dim Server As LoginServerListener = CType(ar.AsyncState, LoginServerListener)
 
         ' ShutDown clears m_LoginServer before Stop, so a callback fired by stopping returns
         ' here.
-        If par.m_LoginServer Is Nothing Then Return
+        If Server.m_LoginServer Is Nothing Then Return
 
-        Dim sock As Net.Sockets.Socket = par.m_LoginServer.EndAcceptSocket(ar)
+        Dim sock As Net.Sockets.Socket = Server.m_LoginServer.EndAcceptSocket(ar)
 
-        Dim conm = New LoginConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
+        Dim Connection = New LoginConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
         SyncLock m_ConnectionList
-            m_ConnectionList.Add(conm)
+            m_ConnectionList.Add(Connection)
         End SyncLock
 
-        par.m_LoginServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
+        Server.m_LoginServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), Server)
     End Sub
 
     Public Shared Sub DoLoginCallback(ar As IAsyncResult)
-        Dim par As LoginConnection = CType(ar.AsyncState, LoginConnection)
+        Dim Connection As LoginConnection = CType(ar.AsyncState, LoginConnection)
         SyncLock m_ConnectionList
-            m_ConnectionList.Remove(par)
+            m_ConnectionList.Remove(Connection)
         End SyncLock
-        EcoDresserverGlobal.theApp.m_Sessions.CreateSession(par)
+        EcoDresserverGlobal.theApp.m_Sessions.CreateSession(Connection)
     End Sub
 
     Public Sub ShutDown()

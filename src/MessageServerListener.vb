@@ -17,26 +17,26 @@ Public Class MessageServerListener
     End Sub
 
     Public Shared Sub DoAcceptSocketCallback(ar As IAsyncResult)
-        Dim par As MessageServerListener = CType(ar.AsyncState, MessageServerListener)
+        Dim Server As MessageServerListener = CType(ar.AsyncState, MessageServerListener)
         ' ShutDown sets m_MessageServer to Nothing before Stop, so a late callback returns here.
-        If par.m_MessageServer Is Nothing Then Return
+        If Server.m_MessageServer Is Nothing Then Return
 
-        Dim sock As Net.Sockets.Socket = par.m_MessageServer.EndAcceptSocket(ar)
+        Dim sock As Net.Sockets.Socket = Server.m_MessageServer.EndAcceptSocket(ar)
 
-        Dim conm = New MessageConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
+        Dim Connection = New MessageConnection(sock, New AsyncCallback(AddressOf DoLoginCallback))
         SyncLock m_ConnectionList
-            m_ConnectionList.Add(conm)
+            m_ConnectionList.Add(Connection)
         End SyncLock
 
-        par.m_MessageServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), par)
+        Server.m_MessageServer.BeginAcceptSocket(New AsyncCallback(AddressOf DoAcceptSocketCallback), Server)
     End Sub
 
     Public Shared Sub DoLoginCallback(ar As IAsyncResult)
-        Dim par As MessageConnection = CType(ar.AsyncState, MessageConnection)
+        Dim Connection As MessageConnection = CType(ar.AsyncState, MessageConnection)
         SyncLock m_ConnectionList
-            m_ConnectionList.Remove(par)
+            m_ConnectionList.Remove(Connection)
         End SyncLock
-        EcoDresserverGlobal.theApp.m_Sessions.AddMessageConnection(par)
+        EcoDresserverGlobal.theApp.m_Sessions.AddMessageConnection(Connection)
     End Sub
 
     Public Sub ShutDown()

@@ -56,11 +56,11 @@ Public Class MetamorForm
             Exit Sub
         End If
 
-        Dim SelectList As CsvItem = Me.ParnerListBox.SelectedItem
-        Me.m_Session.GetGameConnection().UI_Metamorphose(SelectList.m_SealedMonster)
+        Dim SelectedPartner As CsvItem = Me.ParnerListBox.SelectedItem
+        Me.m_Session.GetGameConnection().UI_Metamorphose(SelectedPartner.m_SealedMonster)
 
         Dim MotionManager As SubSystem.MotionManager = theApp.GetMotionManager()
-        Dim Pict As CsvPict = theApp.GetPartnerManager().GetMonsterPict(SelectList.m_SealedMonster)
+        Dim Pict As CsvPict = theApp.GetPartnerManager().GetMonsterPict(SelectedPartner.m_SealedMonster)
         Dim attr As String() = Pict.m_Attr0.Split("_"c)
         ' The number before the first "_" in m_Attr0 picks the list. For example, "1200_3" gives
         ' 1200, so monster motions are shown. CInt throws if that part isn't numeric.

@@ -6,7 +6,7 @@ Public Class MortionForm
     Public m_Session As Session
     Private m_Data As Byte()
 
-    Private Sub MapForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MortionForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ShowList()
     End Sub
 

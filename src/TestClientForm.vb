@@ -30,13 +30,13 @@ Public Class TestClientForm
     End Sub
 
     Public Shared Sub DoReceiveCallback(ByVal ar As IAsyncResult)
-        Dim theApp = CType(ar.AsyncState, TestClientForm)
+        Dim ClientForm = CType(ar.AsyncState, TestClientForm)
         ' FormClosing clears this field before closing the socket, so a late callback stops here.
-        If theApp.m_TcpClient Is Nothing Then Return
-        Dim bytesRead As Integer = theApp.m_TcpClient.Client.EndReceive(ar)
+        If ClientForm.m_TcpClient Is Nothing Then Return
+        Dim bytesRead As Integer = ClientForm.m_TcpClient.Client.EndReceive(ar)
         ' Zero bytes means the peer closed; no further receive is posted.
         If bytesRead = 0 Then
-            theApp.m_TcpClient.Client.Close()
+            ClientForm.m_TcpClient.Client.Close()
             Return
         End If
 
@@ -44,11 +44,11 @@ Public Class TestClientForm
         For i = 0 To bytesRead - 1
             ' The dump shows at most the first 64 bytes, three characters each.
             If i >= 64 Then Exit For
-            sb.AppendFormat("{0:X2} ", theApp.m_RecieveBuffer(i))
+            sb.AppendFormat("{0:X2} ", ClientForm.m_RecieveBuffer(i))
         Next
 
-        Dim stCallback = New SetTextDelegate(AddressOf theApp.SetMessageText)
-        theApp.MessageTextBox.Invoke(stCallback, {DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss.fff ") + sb.ToString + vbNewLine})
+        Dim stCallback = New SetTextDelegate(AddressOf ClientForm.SetMessageText)
+        ClientForm.MessageTextBox.Invoke(stCallback, {DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss.fff ") + sb.ToString + vbNewLine})
 
 #Region "サーバーキーの解析 Prime,Gen,Pub"
         Dim tmp() As Byte, con As BigInteger
@@ -59,26 +59,26 @@ Public Class TestClientForm
         ' hex text at 13, key size at 269, key text at 273. Each receive overwrites the buffer
         ' from 0, so a short message is dropped, not joined with the next.
         If bytesRead < 273 Then
-            theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
+            ClientForm.m_TcpClient.Client.BeginReceive(ClientForm.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, ClientForm)
             Return
         End If
 
-        k.Key1 = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(theApp.m_RecieveBuffer, 0))
-        k.GenSize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(theApp.m_RecieveBuffer, 4))
-        k.Gen = System.Text.Encoding.ASCII.GetString(theApp.m_RecieveBuffer, 8, 1)
+        k.Key1 = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ClientForm.m_RecieveBuffer, 0))
+        k.GenSize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ClientForm.m_RecieveBuffer, 4))
+        k.Gen = System.Text.Encoding.ASCII.GetString(ClientForm.m_RecieveBuffer, 8, 1)
 
-        k.PrimeSize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(theApp.m_RecieveBuffer, 9))
+        k.PrimeSize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ClientForm.m_RecieveBuffer, 9))
         If k.PrimeSize < 0 OrElse k.PrimeSize > bytesRead - 13 Then
-            theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
+            ClientForm.m_TcpClient.Client.BeginReceive(ClientForm.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, ClientForm)
             Return
         End If
         ReDim tmp(k.PrimeSize - 1)
-        Array.Copy(theApp.m_RecieveBuffer, 13, tmp, 0, k.PrimeSize)
+        Array.Copy(ClientForm.m_RecieveBuffer, 13, tmp, 0, k.PrimeSize)
         k.Prime = System.Text.Encoding.ASCII.GetString(tmp)
-        tmp = theApp.Text2ByteArray(k.Prime)
+        tmp = ClientForm.Text2ByteArray(k.Prime)
         ' The text is big-endian; BigInteger wants little-endian.
         Array.Reverse(tmp)
-        theApp.MessageTextBox.Invoke(stCallback, {"Prime:" + k.Prime + vbNewLine})
+        ClientForm.MessageTextBox.Invoke(stCallback, {"Prime:" + k.Prime + vbNewLine})
 
         ' An appended zero byte keeps the top bit from reading as a sign, e.g. {&HFF} is -1 but
         ' {&HFF,0} is 255.
@@ -86,20 +86,20 @@ Public Class TestClientForm
         tmp(tmp.Length - 1) = 0
         svkey = New BigInteger(tmp)
 
-        k.PubSrvKeySize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(theApp.m_RecieveBuffer, 269))
+        k.PubSrvKeySize = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ClientForm.m_RecieveBuffer, 269))
         If k.PubSrvKeySize < 0 OrElse k.PubSrvKeySize > bytesRead - 273 Then
-            theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
+            ClientForm.m_TcpClient.Client.BeginReceive(ClientForm.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, ClientForm)
             Return
         End If
-        k.PubSrvKey = System.Text.Encoding.ASCII.GetString(theApp.m_RecieveBuffer, 273, k.PubSrvKeySize)
-        tmp = theApp.Text2ByteArray(k.PubSrvKey)
+        k.PubSrvKey = System.Text.Encoding.ASCII.GetString(ClientForm.m_RecieveBuffer, 273, k.PubSrvKeySize)
+        tmp = ClientForm.Text2ByteArray(k.PubSrvKey)
         ' The key is as long as the prime: PrimeSize hex characters, i.e. PrimeSize / 2 bytes.
         If tmp.Length < k.PrimeSize \ 2 Then
-            theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
+            ClientForm.m_TcpClient.Client.BeginReceive(ClientForm.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, ClientForm)
             Return
         End If
         Array.Reverse(tmp)
-        theApp.MessageTextBox.Invoke(stCallback, {"SrvPub:" + k.PubSrvKey + vbNewLine})
+        ClientForm.MessageTextBox.Invoke(stCallback, {"SrvPub:" + k.PubSrvKey + vbNewLine})
         ' A zero byte on top, as for the prime, so the key never reads as negative.
         ReDim Preserve tmp(tmp.Length)
         svpub = New BigInteger(tmp)
@@ -116,13 +116,13 @@ Public Class TestClientForm
 #End Region
 
 
-        Dim SharedKey = theApp.m_Crypt.GetShareKey(svpub, C, svkey)
-        theApp.m_Crypt.SetShareKey(SharedKey)
+        Dim SharedKey = ClientForm.m_Crypt.GetShareKey(svpub, C, svkey)
+        ClientForm.m_Crypt.SetShareKey(SharedKey)
 
-        Dim data = theApp.m_Crypt.Encode(System.Text.Encoding.ASCII.GetBytes("0123456789ABCDEF"), 0, 16)
+        Dim data = ClientForm.m_Crypt.Encode(System.Text.Encoding.ASCII.GetBytes("0123456789ABCDEF"), 0, 16)
 
         ' Re-arm for the next message.
-        theApp.m_TcpClient.Client.BeginReceive(theApp.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, theApp)
+        ClientForm.m_TcpClient.Client.BeginReceive(ClientForm.m_RecieveBuffer, 0, 4096, SocketFlags.None, AddressOf DoReceiveCallback, ClientForm)
     End Sub
     Private Sub TestClientForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Dim tcpClient = m_TcpClient

@@ -55,13 +55,13 @@ Namespace SubSystem
             ''' Entries are keyed by EventID, so adding the same EventID twice throws.
             ''' </summary>
             Public Sub AddEvent(ByVal EventID As Integer, ID As Integer, Optional A As FurnitureAnimType = FurnitureAnimType.Simple)
-                Dim m_SkyEvent As New FurnitureEvent
-                With m_SkyEvent
+                Dim NewEvent As New FurnitureEvent
+                With NewEvent
                     .EventID = EventID
                     .AnimType = A
                     .ID = ID
                 End With
-                Me.Add(EventID, m_SkyEvent)
+                Me.Add(EventID, NewEvent)
             End Sub
         End Class
         ''' <summary>
