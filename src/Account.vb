@@ -97,42 +97,42 @@ Public Class Account
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).race))
+            pw.Write(m_Character(i).race)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).form))
+            pw.Write(m_Character(i).form)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).sex))
+            pw.Write(m_Character(i).sex)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CShort(m_Character(i).hair))
+            pw.Write(m_Character(i).hair)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).haircolor))
+            pw.Write(m_Character(i).haircolor)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CShort(m_Character(i).wig))
+            pw.Write(m_Character(i).wig)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).unknown2))
+            pw.Write(m_Character(i).unknown2)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CShort(m_Character(i).face))
+            pw.Write(m_Character(i).face)
         Next
 
         pw.Write(CByte(4))
@@ -147,17 +147,17 @@ Public Class Account
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).wing))
+            pw.Write(m_Character(i).wing)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).wingcolor))
+            pw.Write(m_Character(i).wingcolor)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).job))
+            pw.Write(m_Character(i).job)
         Next
 
         pw.Write(CByte(4))
@@ -167,12 +167,12 @@ Public Class Account
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).lv_base))
+            pw.Write(m_Character(i).lv_base)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).lv_job1))
+            pw.Write(m_Character(i).lv_job1)
         Next
 
         pw.Write(CByte(4))
@@ -182,17 +182,17 @@ Public Class Account
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).lv_job2x))
+            pw.Write(m_Character(i).lv_job2x)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).lv_job2t))
+            pw.Write(m_Character(i).lv_job2t)
         Next
 
         pw.Write(CByte(4))
         For i = 0 To 3
-            pw.Write(CByte(m_Character(i).lv_job3))
+            pw.Write(m_Character(i).lv_job3)
         Next
     End Sub
 
@@ -318,14 +318,14 @@ Public Class Account
         If Race < 3 Then
             ' Races 0 to 2 get items offset by race, so race 2 gets 60156402. Race 3 picks items
             ' by sex, so sex 1 adds 50, giving 50000950.
-            c.Equip(5) = CInt(60156400 + Race)
-            c.Equip(6) = CInt(50240500 + Race)
-            c.Equip(10) = CInt(50240600)
+            c.Equip(5) = 60156400 + Race
+            c.Equip(6) = 50240500 + Race
+            c.Equip(10) = 50240600
         Else
-            c.Equip(2) = CInt(50111700)
-            c.Equip(5) = CInt(50000900 + Sex * 50)
-            c.Equip(6) = CInt(50068500 + Sex * 50)
-            c.Equip(10) = CInt(50060300 + Sex * 50)
+            c.Equip(2) = 50111700
+            c.Equip(5) = 50000900 + Sex * 50
+            c.Equip(6) = 50068500 + Sex * 50
+            c.Equip(10) = 50060300 + Sex * 50
         End If
 
         Return c

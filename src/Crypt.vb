@@ -45,8 +45,7 @@ Public Class Crypt
           &H42, &H72, &H3, &HF1, &H12, &H17, &H5D, &HBC, &HFD}
         Array.Reverse(Pr)
 
-        Dim Prime As System.Numerics.BigInteger = New System.Numerics.BigInteger(Pr)
-        Return Prime
+        Return New System.Numerics.BigInteger(Pr)
     End Function
 
     Public Function GetPrivateKey() As System.Numerics.BigInteger
@@ -54,13 +53,11 @@ Public Class Crypt
         Dim PrivateKey(15) As Byte
         Rng.GetBytes(PrivateKey)
         ReDim Preserve PrivateKey(16)
-        Dim PrivKey As System.Numerics.BigInteger = New System.Numerics.BigInteger(PrivateKey)
-        Return PrivKey
+        Return New System.Numerics.BigInteger(PrivateKey)
     End Function
 
     Public Function GetPublicKey(ByVal Generator As System.Numerics.BigInteger, ByVal PrivateKey As System.Numerics.BigInteger, ByVal Prime As System.Numerics.BigInteger) As System.Numerics.BigInteger
-        Dim PubKey As System.Numerics.BigInteger = System.Numerics.BigInteger.ModPow(Generator, PrivateKey, Prime)
-        Return PubKey
+        Return System.Numerics.BigInteger.ModPow(Generator, PrivateKey, Prime)
     End Function
 
     Public Function GetShareKey(ByVal ClientPublicKey As System.Numerics.BigInteger, ByVal ServerPrivateKey As System.Numerics.BigInteger, ByVal Prime As System.Numerics.BigInteger) As String
@@ -106,9 +103,7 @@ Public Class Crypt
     Public Function Encode(ByVal b() As Byte, ByVal Start As Integer, ByVal Length As Integer) As Byte()
         Dim Trans As Security.Cryptography.ICryptoTransform
         Trans = m_RijndaelManaged.CreateEncryptor
-        Dim RetVal As Byte() = Trans.TransformFinalBlock(b, Start, Length)
-
-        Return RetVal
+        Return Trans.TransformFinalBlock(b, Start, Length)
 
     End Function
 
@@ -116,9 +111,7 @@ Public Class Crypt
         Dim Trans As Security.Cryptography.ICryptoTransform
         Trans = m_RijndaelManaged.CreateDecryptor
 
-        Dim RetVal As Byte() = Trans.TransformFinalBlock(b, Start, Length)
-
-        Return RetVal
+        Return Trans.TransformFinalBlock(b, Start, Length)
 
     End Function
 End Class

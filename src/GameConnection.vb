@@ -1201,7 +1201,7 @@ L_NOT_FG:
                 Case 2000
                     Proc_s07d0(pr, pw)
                 Case Else
-                    Dim ignore = ProcessData_FG(SecPlanePacketType, pr, pw)
+                    ProcessData_FG(SecPlanePacketType, pr, pw)
             End Select
 
             i += PlaneLen + 2
@@ -1852,7 +1852,6 @@ L_NOT_FG:
     End Sub
 
     Public Sub Proc_s05f7(pr As PacketReader, pw As PacketWriter)
-        Dim MenuTarget As Integer = m_Session.m_MenuID
         Dim MenuIndex As Byte = pr.ReadByte
 
         If Not Proc_s05f7_FG(MenuIndex, pw) Then
@@ -1916,10 +1915,8 @@ L_NOT_FG:
 
     Public Sub UI_AddItemInventory(ItemID() As Integer, Count() As Short)
         Dim pw As New PacketWriter()
-        Dim uLen As Integer
-        uLen = ItemID.Count
         BulkInit()
-        For i = 0 To uLen - 1
+        For i = 0 To ItemID.Count - 1
             If Not m_Character.m_Items.CheckAddItem(ItemID(i), Count(i)) Then Exit For
             Dim UpGrade() As Item = Nothing
             Dim StackList() As Item = Nothing
@@ -2037,18 +2034,15 @@ L_NOT_FG:
             Return
         End If
 
-        Dim ItemNameSTR As String
         Dim TargItemElm = theApp.m_ItemManager.GetElement(TargItem.m_ItemID)
         If TargItemElm Is Nothing Then
             Write_r07d1(pw, -2)
             Return
         End If
 
-        ItemNameSTR = TargItemElm.m_Name
-
         pw.Init(1001)
         pw.WD(-1)
-        pw.WriteTZSTR(ItemNameSTR & "を" & Num.ToString & "個失いました")
+        pw.WriteTZSTR(TargItemElm.m_Name & "を" & Num.ToString & "個失いました")
         Response(pw)
 
         If Num = TargItem.m_Count Then

@@ -275,15 +275,11 @@ Public Class Character
     ''' DRESSER形式ファイルからインポートする
     ''' </summary>
     Public Function ImportDresserFile(ByVal sr As System.IO.TextReader) As Integer
-        Dim x As String = Me.chara_name
-
         Dim line As String
         Dim tmp As String
         Dim ary() As String
         Dim item As CsvItem
         Dim xp As CsvItem.EQ_POS
-
-        Me.chara_name = x
 
         ' Equip is not cleared first. Slots not named by an Item line keep the previous equipment,
         ' and a later item for the same slot overwrites an earlier one.
@@ -477,11 +473,11 @@ Public Class Character
         pw.WriteByte(0) ' 0:人型
         pw.WriteByte(&HFF)                   'sex
         ' &HFFFFS is a Short literal that already equals -1, so every bit of the field is set.
-        pw.WriteShort(CShort(&HFFFFS))      'hair
+        pw.WriteShort(&HFFFFS)               'hair
         pw.WriteByte(&HFF)                   'hair color
-        pw.WriteShort(CShort(&HFFFFS))      'wig
+        pw.WriteShort(&HFFFFS)               'wig
         pw.WriteByte(&HFF)
-        pw.WriteShort(CShort(&HFFFFS))      'face
+        pw.WriteShort(&HFFFFS)               'face
         pw.WriteByte(0)                      'base lv
         pw.WriteByte(&HFF)                   'ex
         pw.WriteByte(&HFF)                   'wing

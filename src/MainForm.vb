@@ -177,7 +177,7 @@ Partial Public Class MainForm
         Dim f As New WarehouseForm
         f.Top = Me.Top + 50
         f.Left = Me.Left + 50
-        f.m_Session = theApp.m_Sessions.GetSession(0)
+        f.m_Session = session
         ' The warehouse is opened on the session only after the dialog returns OK.
         If f.ShowDialog() = DialogResult.OK Then
             session.GetGameConnection.UI_OpenWarehouse()
@@ -255,12 +255,10 @@ Partial Public Class MainForm
         Dim gc As GameConnection = session.GetGameConnection
 
         If gc IsNot Nothing AndAlso session.GetSelectedCharacter IsNot Nothing Then
-            Dim pos As Point = gc.m_Location
             Dim chara As Character = session.GetSelectedCharacter
-            Dim locText As String = String.Format("( {0}, {1}, {2} )", pos.X, pos.Y, gc.m_Dir)
 
             MapTextBox.Text = theApp.m_MapManager.GetElement(chara.m_MapID).m_MapName
-            pos = chara.m_GridPos
+            Dim pos As Point = chara.m_GridPos
             GLocTextBox.Text = String.Format("( {0}, {1}, {2} )", pos.X, pos.Y, chara.m_Dir)
 
             gc.MovePartner()

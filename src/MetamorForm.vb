@@ -29,7 +29,6 @@ Public Class MetamorForm
 
     Private Sub GroupComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupComboBox.SelectedIndexChanged
         Dim PartnerManager As SubSystem.PartnerManager = theApp.GetPartnerManager()
-        Dim Group As String = Me.GroupComboBox.SelectedItem.ToString()
         Dim NewFile As CsvItemFile
         ' Index 0 filters by every listed group, not only the first one.
         If Me.GroupComboBox.SelectedIndex = 0 Then

@@ -87,7 +87,7 @@ Public Class Partner
                 End If
         End Select
         m_GridPos = Loc
-        m_Dir = CByte(Dir)
+        m_Dir = Dir
 
         Dim MapElm = theApp.m_MapManager.GetElement(m_MapID)
         m_Location = MapElm.ToNormalLocation(m_GridPos)

@@ -1,5 +1,3 @@
-Imports Microsoft.VisualBasic.FileIO
-
 ''' <summary>
 ''' Dialog that picks an item-list file for each of the four storage slots of the session.
 ''' </summary>
@@ -44,7 +42,6 @@ Public Class WarehouseForm
         Dim IL() As ItemList = {game.m_Warehouse1, game.m_Warehouse2, game.m_Warehouse3, game.m_Warehouse4}
 
         Dim csvFile As String
-        Dim MyReader As TextFieldParser = Nothing
 
         For i = 0 To 3
             ' Both no selection (-1) and "(なし)" (0) leave that slot unchanged.

@@ -59,8 +59,6 @@ Public Class LayoutList
         NewFurniture.RZ = LocRot(5)
         NewFurniture.MotionID = 111
 
-        Dim Result = NewFurniture
-
         ' Picks the lowest free id from 60001 upward, so ids freed by RemoveFurniture are reused.
         ' With ids 60001 and 60003 taken, the new one is 60002.
         Dim CurrentInstanceID As Int32 = 60001
@@ -74,22 +72,21 @@ Public Class LayoutList
             Next
 
             If Not FindDup Then
-                Result.InstanceID = CurrentInstanceID
+                NewFurniture.InstanceID = CurrentInstanceID
                 Exit While
             End If
             CurrentInstanceID += 1
         End While
 
-        Dim FurnitureElm = theApp.m_ItemManager.GetElement(Result.ItemID)
         If IsRoom Then
-            Result.Pos = EcoDresserver.Item.StoragePos.SP_FG_RoomItem
+            NewFurniture.Pos = EcoDresserver.Item.StoragePos.SP_FG_RoomItem
         Else
-            Result.Pos = EcoDresserver.Item.StoragePos.SP_FG_GardenItem
+            NewFurniture.Pos = EcoDresserver.Item.StoragePos.SP_FG_GardenItem
         End If
 
-        Add(Result)
+        Add(NewFurniture)
 
-        Return Result
+        Return NewFurniture
     End Function
 
     ''' <summary>

@@ -116,8 +116,8 @@ Namespace SubSystem
                 End If
                 br = New BinaryReader(New MemoryStream(csvdata))
                 br.BaseStream.Seek(36, SeekOrigin.Begin)
-                m_MapSize.Width = CInt(br.ReadInt16)
-                m_MapSize.Height = CInt(br.ReadInt16)
+                m_MapSize.Width = br.ReadInt16
+                m_MapSize.Height = br.ReadInt16
                 m_MAPLoaded = True
             Catch ex As Exception
                 Return False
@@ -138,8 +138,7 @@ Namespace SubSystem
             ' 7). Integer division truncates toward zero, so -550 still gives column 0.
             Dim ox As Integer = -m_MapSize.Width * 50
             Dim oy As Integer = m_MapSize.Height * 50
-            Dim v As New Point((p.X - ox) \ 100, (oy - p.Y) \ 100)
-            Return v
+            Return New Point((p.X - ox) \ 100, (oy - p.Y) \ 100)
         End Function
 
         Public Function ToNormalLocation(ByVal p As Point) As Point
@@ -147,8 +146,7 @@ Namespace SubSystem
             ' by 10 map, (7, 7) gives (250, -250).
             Dim ox As Integer = -m_MapSize.Width * 50 + 50
             Dim oy As Integer = m_MapSize.Height * 50 - 50
-            Dim v As New Point((p.X * 100 + ox), (oy - p.Y * 100))
-            Return v
+            Return New Point((p.X * 100 + ox), (oy - p.Y * 100))
         End Function
 
         ''' <summary>

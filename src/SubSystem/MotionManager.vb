@@ -42,19 +42,16 @@ Namespace SubSystem
                 Dim SubActTbl As New Dictionary(Of Integer, CsvLine)
                 Dim CommonRegist As New HashSet(Of Integer)
                 CsvReader.Initialize(Data)
-                For Each Line In CsvReader
-                    Item = Line
+                For Each Item In CsvReader
                     ' Non-numeric first columns, such as headers, are skipped. CommonRegist keeps
                     ' each ID once, so the dictionary Add never sees a duplicate.
                     If IsNumeric(Item.m_Item(0)) Then
                         '+' "0","歩く","0","","0","0","0","0",
                         '+' "1","走る","1","","0","0","0","0",
                         If Not CommonRegist.Contains(Item.m_Item(0)) Then
-                            Dim CharaActTbl As Motion = Nothing
-                            CharaActTbl = New Motion
-                            CharaActTbl.ID = Item.m_Item(0)
-                            CharaActTbl.LoopFlag = CByte(1)
-                            m = CharaActTbl
+                            m = New Motion
+                            m.ID = Item.m_Item(0)
+                            m.LoopFlag = 1
                             manager.m_CharaMotionList.Add(m)
                             manager.m_CharaMotionDic.Add(m.ID, m)
                             CommonRegist.Add(Item.m_Item(0))
@@ -65,20 +62,17 @@ Namespace SubSystem
                 ' overwritten, and new IDs are appended after those already listed. Column 2 is
                 ' the ID, 3 the name and 4 the loop flag.
                 CsvReader.Initialize(MotionData)
-                For Each Line In CsvReader
-                    Item = Line
+                For Each Item In CsvReader
                     If IsNumeric(Item.m_Item(2)) Then
                         If manager.m_CharaMotionDic.ContainsKey(Item.m_Item(2)) Then
-                            Dim CharaActTbl As Motion = manager.m_CharaMotionDic(Item.m_Item(2))
-                            CharaActTbl.Name = Item.m_Item(3)
-                            CharaActTbl.LoopFlag = CByte(Item.m_Item(4))
+                            m = manager.m_CharaMotionDic(Item.m_Item(2))
+                            m.Name = Item.m_Item(3)
+                            m.LoopFlag = CByte(Item.m_Item(4))
                         Else
-                            Dim CharaActTbl As Motion = Nothing
-                            CharaActTbl = New Motion
-                            CharaActTbl.ID = Item.m_Item(2)
-                            CharaActTbl.Name = Item.m_Item(3)
-                            CharaActTbl.LoopFlag = CByte(Item.m_Item(4))
-                            m = CharaActTbl
+                            m = New Motion
+                            m.ID = Item.m_Item(2)
+                            m.Name = Item.m_Item(3)
+                            m.LoopFlag = CByte(Item.m_Item(4))
                             manager.m_CharaMotionList.Add(m)
                             manager.m_CharaMotionDic.Add(m.ID, m)
 
@@ -99,10 +93,8 @@ Namespace SubSystem
                         Dim ActID As Integer = CInt(ActLine.m_Item(i))
                         Dim m2 As Motion = Nothing
                         If manager.m_CharaMotionDic.TryGetValue(ActID, m2) = False Then
-                            Dim CharaActTbl As Motion = Nothing
-                            CharaActTbl = New Motion
-                            CharaActTbl.ID = ActLine.m_Item(i)
-                            m2 = CharaActTbl
+                            m2 = New Motion
+                            m2.ID = ActLine.m_Item(i)
                             m2.Name = NameLine.m_Item(i)
                             manager.m_CharaMotionList.Add(m2)
                             manager.m_CharaMotionDic.Add(m2.ID, m2)
@@ -128,12 +120,10 @@ Namespace SubSystem
                 For Each Line In ChrTogetherTbl
                     If IsNumeric(Line.m_Item(6)) Then
                         If Not manager.m_CharaMotionDic.ContainsKey(Line.m_Item(6)) Then
-                            Dim CharaActTbl As Motion = Nothing
-                            CharaActTbl = New Motion
-                            CharaActTbl.ID = Line.m_Item(6)
-                            CharaActTbl.Name = "パートナー連動"
-                            CharaActTbl.LoopFlag = CByte(0)
-                            Dim m = CharaActTbl
+                            Dim m As New Motion
+                            m.ID = Line.m_Item(6)
+                            m.Name = "パートナー連動"
+                            m.LoopFlag = 0
                             manager.m_CharaMotionList.Add(m)
                             manager.m_CharaMotionDic.Add(m.ID, m)
 
@@ -179,8 +169,7 @@ Namespace SubSystem
             ' decoded as UTF-16 little-endian.
             ReDim m_Data(dsize - 1)
             GetReadBuffer(m_Data, dsize)
-            Dim enc As Encoding = Encoding.Unicode
-            Dim str As String = enc.GetString(m_Data)
+            Dim str As String = Encoding.Unicode.GetString(m_Data)
 
             Dim strs() As String = str.Split(",")
             ctl.Items.Clear()
@@ -195,7 +184,7 @@ Namespace SubSystem
                     ' own entry rather than the one held in the dictionary. Unknown IDs keep no
                     ' name and loop flag 1.
                     m2 = m
-                    m2.LoopFlag = CByte(1)
+                    m2.LoopFlag = 1
                     If m_CharaMotionDic.TryGetValue(CInt(strs(i)), m) Then
                         m2.Name = m.Name
                         m2.LoopFlag = m.LoopFlag

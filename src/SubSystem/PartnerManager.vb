@@ -121,12 +121,11 @@ Namespace SubSystem
                         Dim pict As CsvPict = manager.m_MonsterPict.GetElement(Item.m_SealedMonster)
 
 
-                        Dim p As New PartnerItem
+                        Dim pi As New PartnerItem
                         ' Items that no branch below matches stay in the "other" group.
-                        p.m_GroupName = GROUP_NAME_OTHER
-                        p.m_Item = Item
-                        p.m_Pict = pict
-                        Dim pi As PartnerItem = p
+                        pi.m_GroupName = GROUP_NAME_OTHER
+                        pi.m_Item = Item
+                        pi.m_Pict = pict
 
                         Dim name As String = Item.m_Name
                         Dim comment As String = Item.m_Comment
