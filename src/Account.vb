@@ -84,113 +84,113 @@ Public Class Account
     End Function
 
     ''' <summary>
-    ''' Packet 40 sends one block per field, and each block is a count byte of 4 followed by one
-    ''' value per slot in slot order. Block order and value widths make up the wire layout. CByte
-    ''' throws OverflowException for values outside 0 to 255.
+    ''' Packet 40 sends one block per field, and each block is a count byte of MAX_CHAR_COUNT
+    ''' followed by one value per slot in slot order. Block order and value widths make up the wire
+    ''' layout. CByte throws OverflowException for a quest value outside 0 to 255.
     ''' </summary>
     Public Sub WriteR0028(ByVal pw As PacketWriter)
         pw.Init(40)
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.WriteTSTR(m_Character(i).chara_name)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).race)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).form)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).sex)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).hair)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).haircolor)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).wig)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).unknown2)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).face)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(CShort(m_Character(i).base_lv))
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(CShort(m_Character(i).ex))
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).wing)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).wingcolor)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).job)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).m_MapID)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).lv_base)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).lv_job1)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(CByte(m_Character(i).quest))
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).lv_job2x)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).lv_job2t)
         Next
 
-        pw.Write(CByte(4))
+        pw.Write(CByte(MAX_CHAR_COUNT))
         For i = 0 To 3
             pw.Write(m_Character(i).lv_job3)
         Next
@@ -318,14 +318,14 @@ Public Class Account
         If Race < 3 Then
             ' Races 0 to 2 get items offset by race, so race 2 gets 60156402. Race 3 picks items
             ' by sex, so sex 1 adds 50, giving 50000950.
-            c.Equip(5) = 60156400 + Race
-            c.Equip(6) = 50240500 + Race
-            c.Equip(10) = 50240600
+            c.Equip(CsvItem.EQ_POS.EQ_POS_TOPS) = 60156400 + Race
+            c.Equip(CsvItem.EQ_POS.EQ_POS_BOTTOMS) = 50240500 + Race
+            c.Equip(CsvItem.EQ_POS.EQ_POS_SHOES) = 50240600
         Else
-            c.Equip(2) = 50111700
-            c.Equip(5) = 50000900 + Sex * 50
-            c.Equip(6) = 50068500 + Sex * 50
-            c.Equip(10) = 50060300 + Sex * 50
+            c.Equip(CsvItem.EQ_POS.EQ_POS_FACE) = 50111700
+            c.Equip(CsvItem.EQ_POS.EQ_POS_TOPS) = 50000900 + Sex * 50
+            c.Equip(CsvItem.EQ_POS.EQ_POS_BOTTOMS) = 50068500 + Sex * 50
+            c.Equip(CsvItem.EQ_POS.EQ_POS_SHOES) = 50060300 + Sex * 50
         End If
 
         Return c

@@ -197,9 +197,9 @@ Public Class CsvItemFile
         Do While Not TFP.EndOfData
             Try
                 Dim ReadBuff() As String = TFP.ReadFields()
-                If IsNumeric(ReadBuff(0)) Then
+                If IsNumeric(ReadBuff(CSVPOS_ITEMID)) Then
 
-                    Dim ID As Integer = ReadBuff(0)
+                    Dim ID As Integer = ReadBuff(CSVPOS_ITEMID)
 
                     Dim CsvItem = New CsvItem() With {
                         .m_ItemID = ID,

@@ -55,10 +55,10 @@ Public Class CsvPartnerInfoFile
         Do While Not TFP.EndOfData
             Try
                 Dim ReadBuff() As String = TFP.ReadFields()
-                If IsNumeric(ReadBuff(0)) Then
+                If IsNumeric(ReadBuff(CSVPOS_PARTNERID)) Then
 
-                    Dim PartnerID As Integer = ReadBuff(0)
-                    Dim Name As String = ReadBuff(1)
+                    Dim PartnerID As Integer = ReadBuff(CSVPOS_PARTNERID)
+                    Dim Name As String = ReadBuff(CSVPOS_NAME)
 
                     Dim CsvPartnerInfo = New CsvPartnerInfo(PartnerID, Name)
 

@@ -41,11 +41,11 @@ Public Class CsvPictFile
         Do While Not TFP.EndOfData
             Try
                 Dim ReadBuff() As String = TFP.ReadFields()
-                If IsNumeric(ReadBuff(0)) Then
+                If IsNumeric(ReadBuff(CSVPOS_PICTID)) Then
 
-                    Dim PictID As Integer = ReadBuff(0)
-                    Dim Name As String = ReadBuff(1)
-                    Dim Attr0 As String = ReadBuff(2)
+                    Dim PictID As Integer = ReadBuff(CSVPOS_PICTID)
+                    Dim Name As String = ReadBuff(CSVPOS_NAME)
+                    Dim Attr0 As String = ReadBuff(CSVPOS_ATTR0)
 
                     Dim CsvPict = New CsvPict(PictID, Name, Attr0)
 

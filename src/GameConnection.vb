@@ -8,7 +8,7 @@ Public Class GameConnection
     Private Const WH_LOC_TAB3 = 110
     Private Const WH_LOC_TAB4 = 111
 
-    Public m_Warehouse1 As New ItemList(0, Item.StoragePos.SP_Warehouse1, 200000000, 300)
+    Public m_Warehouse1 As New ItemList(WH_LOC_TAB1, Item.StoragePos.SP_Warehouse1, 200000000, 300)
     Public m_Warehouse2 As New ItemList(WH_LOC_TAB2, Item.StoragePos.SP_Warehouse2, 200000000, 300)
     Public m_Warehouse3 As New ItemList(WH_LOC_TAB3, Item.StoragePos.SP_Warehouse1, 200000000, 300)
     Public m_Warehouse4 As New ItemList(WH_LOC_TAB4, Item.StoragePos.SP_Warehouse4, 200000000, 300)

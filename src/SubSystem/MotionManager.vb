@@ -31,10 +31,10 @@ Namespace SubSystem
         ''' </summary>
         Public Shared Function Create() As MotionManager
             Dim manager As MotionManager = Nothing
-            Dim Data = LoadArchive(1, "sub_act_tbl.csv")
-            Dim MotionData = LoadArchive(1, "motion.csv")
-            Dim ChrActData = LoadArchive(1, "chr_act_tbl.csv")
-            Dim ChrTogether = LoadArchive(1, "partner_motion_together.csv")
+            Dim Data = LoadArchive(LibEcoDr.ArchiveType.ID_MASTER, "sub_act_tbl.csv")
+            Dim MotionData = LoadArchive(LibEcoDr.ArchiveType.ID_MASTER, "motion.csv")
+            Dim ChrActData = LoadArchive(LibEcoDr.ArchiveType.ID_MASTER, "chr_act_tbl.csv")
+            Dim ChrTogether = LoadArchive(LibEcoDr.ArchiveType.ID_MASTER, "partner_motion_together.csv")
             If Data IsNot Nothing AndAlso MotionData IsNot Nothing Then
                 manager = New MotionManager
                 Dim CsvReader As New CsvReader(Of CsvLine)

@@ -90,8 +90,8 @@ Namespace SubSystem
             ' Glob collects lore name stems in item order, so the fallback branch below can only
             ' match stems from earlier items.
             Dim Glob As New List(Of String)
-            Dim DataInfo() As Byte = LoadArchive(1, "partner_info.csv")
-            Dim DataPict() As Byte = LoadArchive(1, "monsterpict.csv")
+            Dim DataInfo() As Byte = LoadArchive(LibEcoDr.ArchiveType.ID_MASTER, "partner_info.csv")
+            Dim DataPict() As Byte = LoadArchive(LibEcoDr.ArchiveType.ID_MASTER, "monsterpict.csv")
             If DataInfo IsNot Nothing AndAlso DataPict IsNot Nothing Then
                 ' 表示用リストに保持させるキャラの一覧作成
                 manager = New PartnerManager
