@@ -1078,7 +1078,6 @@ L_NOT_FG:
         Dim pw As New PacketWriter()
         i = 0
         Do
-            Dim PlanePacketType As Short
             Dim SecPlanePacketType As Short
 
             Dim PlaneLen As Integer = Data(i) * 256 + Data(i + 1)

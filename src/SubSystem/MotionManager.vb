@@ -39,7 +39,6 @@ Namespace SubSystem
                 manager = New MotionManager
                 Dim CsvReader As New CsvReader(Of CsvLine)
                 Dim Item As CsvLine = Nothing, m As Motion
-                Dim SubActTbl As New Dictionary(Of Integer, CsvLine)
                 Dim CommonRegist As New HashSet(Of Integer)
                 CsvReader.Initialize(Data)
                 For Each Item In CsvReader
